@@ -1,0 +1,14 @@
+using Cocos2D;
+
+namespace Alien
+{
+		/// <summary>
+		/// Empty placeholder type with no state or behaviour.
+		/// </summary>
+		public class BGSkyLayer
+		{
+				public BGSkyLayer ()
+				{
+				}
+		}
+}
