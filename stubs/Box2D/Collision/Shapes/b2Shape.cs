@@ -1,0 +1,21 @@
+// Stand-in for Box2D's b2Shape: the common base of the circle, polygon and chain shapes.
+using System.Numerics;
+using Box2D.Common;
+
+namespace Box2D.Collision.Shapes
+{
+    public abstract class b2Shape
+    {
+        internal abstract b2ShapeType Type { get; }
+
+        internal abstract void Bounds(Xf xf, out Vector2 lower, out Vector2 upper);
+
+        internal virtual float Area { get { return 0; } }
+
+        // Centre of the area, in body coordinates.
+        internal virtual Vector2 Center { get { return Vector2.Zero; } }
+
+        // Integral of the squared distance from the centre over the area.
+        internal virtual float PolarMoment { get { return 0; } }
+    }
+}
