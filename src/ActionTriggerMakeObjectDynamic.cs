@@ -16,7 +16,7 @@ namespace Alien
 
         public override void OnTrigger(ContactListener listen, GameBody pObject, b2Fixture pFixtureExternal, b2Fixture pFixtureInteral)
         {
-            this.GetBody().GetObjectChildBody().MakeDynamic();
+            GameLayer.Instance.ScheduleOnce(dt => this.GetBody().GetObjectChildBody().MakeDynamic(), 0);
         }
     }
 }

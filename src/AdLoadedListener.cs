@@ -2,11 +2,6 @@ using Android.Gms.Ads;
 
 namespace Alien
 {
-	public delegate void AdLoadedEvent();
-	public delegate void AdClosedEvent();
-	public delegate void AdOpenedEvent();
-	public delegate void AdLeftApplicationEvent();
-
 	/// <summary>
 	/// Forwards the AdListener callbacks to C# events; each event may have no subscribers.
 	/// </summary>

@@ -25,12 +25,12 @@ namespace Alien
 
 		public AdLoadingLayer ()
 		{
-			this.Color = new CCColor3B (Color.Black);
+			this.Color = new CCColor3B (Microsoft.Xna.Framework.Color.Black);
 			this.Opacity = 0xff;
 
 			CCLabel label = new CCLabel ("Loading ad...", "MarkerFelt", 22);
 			label.Position = CCDirector.SharedDirector.WinSize.Center;
-			label.Color = new CCColor3B(Color.LightGray);
+			label.Color = new CCColor3B(Microsoft.Xna.Framework.Color.LightGray);
 			AddChild (label);
 		}
 

@@ -67,8 +67,7 @@ namespace Alien
             bodyDef.gravityScale = gravityScale;
             CCLog.Log("Body Position: " + pos.ToString());
             bodyDef.position.Set(pos.x, pos.y);
-            // The angle is passed through the radians-to-degrees macro before it reaches Box2D.
-            bodyDef.angle = CCMacros.CCRadiansToDegrees(angle);
+            bodyDef.angle = angle;
             // The object, not the parameters, decides static, kinematic or dynamic; SensorMover
             // always answers kinematic.
             bodyDef.type = Object.Getb2BodyType();

@@ -15,7 +15,7 @@ namespace Alien
 			CMManager = new CMChildManager(this);
 		}
 
-		public void AddChild(CMCCNodeHolder child, int zOrder)
+		public void AddChild(CMCCNodeHolder child, int zOrder = 0)
 		{
 			CMManager.AddChild(child, zOrder);
 		}

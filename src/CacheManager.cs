@@ -114,6 +114,16 @@ namespace Alien
             AddTexture(plist, null, true, priority, priorityCanChange, type, DefaultSurfaceFormat);
         }
 
+        public static void AddPlistTexture(String plist, String folder, RAMPriority priority, Boolean priorityCanChange)
+        {
+            AddTexture(plist, folder, true, priority, priorityCanChange, BodyType.None, DefaultSurfaceFormat);
+        }
+
+        public static void AddPlistTexture(String plist)
+        {
+            AddPlistTexture(plist, RAMPriority.Medium, false, BodyType.None);
+        }
+
         private static void AddPlistTexture(String plist, String folder, Boolean shouldOverwrite)
         {
             String pListPath = SpriteAnimationHelper.GetPListPath(folder, plist);
@@ -174,6 +184,11 @@ namespace Alien
         public static void AddTexture(String spriteName, RAMPriority priority, Boolean canchangeoriority)
         {
             AddTexture(spriteName, "" /*pListFolder*/, false /*IsAnimated*/, priority, canchangeoriority, BodyType.None, DefaultSurfaceFormat);
+        }
+
+        public static void AddTexture(String spriteName)
+        {
+            AddTexture(spriteName, RAMPriority.Medium, false, BodyType.None, DefaultSurfaceFormat);
         }
 
         /// <summary>
@@ -250,6 +265,11 @@ namespace Alien
         public static CCSprite GetSpriteWithDefaults(String spriteName)
         {
             return GetSpriteFromTexture(spriteName, RAMPriority.Medium, false, BodyType.None, DefaultSurfaceFormat);
+        }
+
+        public static CCSprite GetSpriteFromTexture(String spriteName)
+        {
+            return GetSpriteWithDefaults(spriteName);
         }
         #endregion Add
         #endregion Texture

@@ -822,9 +822,8 @@ namespace Alien
 
 		private bool CanPlayOuchSound(GameBody body)
 		{
-			// Checks this body's own type, not the body hit, and needs it moving and more than 60
-			// ticks since the last ouch.
-			return GetBody().GameBodyType == BodyType.Wall && GetBody().GetSpeed() > 0 && TimeSinceLastOuch > 60;
+			// Checks the body hit, and needs it moving and more than 60 ticks since the last ouch.
+			return body.GameBodyType == BodyType.Wall && GetBody().GetSpeed() > 0 && TimeSinceLastOuch > 60;
 		}
 
 		private void WarpToInitialLocation()

@@ -313,6 +313,7 @@ namespace Alien
 		{
 			Stage.Stats.FragmentCollected = fragmentCollected;
 			Unschedule(Tick);
+			Unschedule(Counter.Update);
 			ShowScoreboardIfNotAlready();
 
 			RemoveTutorialSwipeLayer();

@@ -1,5 +1,6 @@
 using Microsoft.Xna.Framework;
 using Microsoft.Xna.Framework.Graphics;
+using Microsoft.Xna.Framework.Input;
 using Cocos2D;
 using System;
 
@@ -41,6 +42,8 @@ namespace Alien
 
         protected override void Update(GameTime gameTime)
         {
+            if (GamePad.GetState(PlayerIndex.One).Buttons.Back == ButtonState.Pressed)
+                ProcessBackClick();
             base.Update(gameTime);
 			
         }

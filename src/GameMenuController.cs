@@ -34,6 +34,11 @@ namespace Alien
 			Init ();
 		}
 
+		public static CCScene GetScene()
+		{
+			return GetScene(false, false);
+		}
+
 		public static CCScene GetScene(bool backEnabled, bool showStages)
 		{
 			var controller = new GameMenuController (backEnabled, showStages);

@@ -671,6 +671,9 @@ namespace Alien
                     GameData.SharedData.CurrentBackgroundMusic = BackGroundMusic.Title;
                     PlayBackgroundMusic();
                     break;
+                case BackGroundMusicCommand.Silence:
+                    StopBackgroundMusic();
+                    break;
             }
 
         }

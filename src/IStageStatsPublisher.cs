@@ -1,5 +1,4 @@
 using Cocos2D;
-using SocialNetwork;
 
 namespace Alien
 {

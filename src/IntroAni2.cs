@@ -34,10 +34,10 @@ namespace Alien
         public override Dictionary<string, int> OnLoadSpriteFrames(Dictionary<string, int> spriteFrameNames)
         {
             // All four sheets must be released in OnExit in the same set, or they stay cached.
-            CacheManager.AddPlistTexture(BaseFilenameSpace, IntrosFolder, Cache.RAMPriority.High, false, BodyType.Wall);
-            CacheManager.AddPlistTexture(BaseFilenameBubble, IntrosFolder, Cache.RAMPriority.High, false, BodyType.Wall);
-            CacheManager.AddPlistTexture(BaseFilenameShip, IntrosFolder, Cache.RAMPriority.High, false, BodyType.Wall);
-            CacheManager.AddPlistTexture(BaseFilenameSweat, IntrosFolder, Cache.RAMPriority.High, false, BodyType.Wall);
+            CacheManager.AddPlistTexture(BaseFilenameSpace, IntrosFolder, RAMPriority.High, false, BodyType.Wall);
+            CacheManager.AddPlistTexture(BaseFilenameBubble, IntrosFolder, RAMPriority.High, false, BodyType.Wall);
+            CacheManager.AddPlistTexture(BaseFilenameShip, IntrosFolder, RAMPriority.High, false, BodyType.Wall);
+            CacheManager.AddPlistTexture(BaseFilenameSweat, IntrosFolder, RAMPriority.High, false, BodyType.Wall);
 
             return spriteFrameNames;
         }
@@ -84,7 +84,7 @@ namespace Alien
             SpriteFrameRepeatAnimation frameSweat = new SpriteFrameRepeatAnimation(BaseFilenameSweat, IntrosFolder, SweatMaxFrame, AnimationInterval, sweatCoord, true, true);
 
             /* Earth */
-            CCSprite earth = IntroAni2.GetSpriteFromImage(GetImagePath(FilenameEarth));
+            CCSprite earth = GetSpriteFromImage(GetImagePath(FilenameEarth));
             // The earth is placed by its own image size rather than the window. For a 400x300
             // image its centre is at (60, 75), so part of the image hangs off the lower left of
             // the screen.

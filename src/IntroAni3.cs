@@ -47,9 +47,9 @@ namespace Alien
         /* Override */
         public override Dictionary<string, int> OnLoadSpriteFrames(Dictionary<string, int> spriteFrameNames)
         {
-            CacheManager.AddPlistTexture(BaseFilenameSpace, IntrosFolder, Cache.RAMPriority.High, false, BodyType.Wall);
-            CacheManager.AddPlistTexture(BaseFilenameStartFire, IntrosFolder, Cache.RAMPriority.High, false, BodyType.Wall);
-            CacheManager.AddPlistTexture(BaseFilenameSubsequentFire, IntrosFolder, Cache.RAMPriority.High, false, BodyType.Wall);
+            CacheManager.AddPlistTexture(BaseFilenameSpace, IntrosFolder, RAMPriority.High, false, BodyType.Wall);
+            CacheManager.AddPlistTexture(BaseFilenameStartFire, IntrosFolder, RAMPriority.High, false, BodyType.Wall);
+            CacheManager.AddPlistTexture(BaseFilenameSubsequentFire, IntrosFolder, RAMPriority.High, false, BodyType.Wall);
 
             return spriteFrameNames;
         }
@@ -74,7 +74,7 @@ namespace Alien
 
             float positionX = ccWinSize.Width / 2;
             float positionY = ccWinSize.Height / 2;
-            CCSprite outline = IntroAni3.GetSpriteFromImage(GetImagePath(FilenameOutline));
+            CCSprite outline = GetSpriteFromImage(GetImagePath(FilenameOutline));
             outline.PositionX = positionX;
             outline.PositionY = positionY;
 
@@ -82,7 +82,7 @@ namespace Alien
             SpriteFrameRepeatAnimation frameSpace = new SpriteFrameRepeatAnimation(BaseFilenameSpace, IntrosFolder, SpaceMaxFrame, AnimationInterval, spaceCoord, true, true);
 
             /* Earth */
-            CCSprite earth = IntroAni3.GetSpriteFromImage(GetImagePath(FilenameEarth));
+            CCSprite earth = GetSpriteFromImage(GetImagePath(FilenameEarth));
             earth.PositionX = winWidth * 0.15f;
             earth.PositionY = winHeight * 0.1f;
 
@@ -97,14 +97,14 @@ namespace Alien
             float fireWidth = startUpSprite.ContentSize.Width;
             float fireHeight = startUpSprite.ContentSize.Height;
 
-            CCSprite ship = IntroAni3.GetSpriteFromImage(GetImagePath(FilenameShip));
+            CCSprite ship = GetSpriteFromImage(GetImagePath(FilenameShip));
             // The ship is offset left and down from the fire's centre by a fraction of the fire
             // frame. For a 100x100 frame it sits at fireX - 14.4 and fireY - 5.1.
             ship.PositionX = fireX - (fireWidth / 2 - fireWidth * 0.35636f);
             ship.PositionY = fireY - (fireHeight / 2 - fireHeight * 0.44928f);
 
             // Ship Parts
-            CCSprite shipParts = IntroAni3.GetSpriteFromImage(GetImagePath(FilenameShipParts));
+            CCSprite shipParts = GetSpriteFromImage(GetImagePath(FilenameShipParts));
             shipParts.PositionX = winWidth * 0.7f;
             shipParts.PositionY = winHeight * 0.25f;
 

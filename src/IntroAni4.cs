@@ -33,8 +33,8 @@ namespace Alien
         /* Override */
         public override Dictionary<string, int> OnLoadSpriteFrames(Dictionary<string, int> spriteFrameNames)
         {
-            CacheManager.AddPlistTexture(BaseFilenameShip, IntrosFolder, Cache.RAMPriority.High, false, BodyType.Wall);
-            CacheManager.AddPlistTexture(BaseFilenameSmoke, IntrosFolder, Cache.RAMPriority.High, false, BodyType.Wall);
+            CacheManager.AddPlistTexture(BaseFilenameShip, IntrosFolder, RAMPriority.High, false, BodyType.Wall);
+            CacheManager.AddPlistTexture(BaseFilenameSmoke, IntrosFolder, RAMPriority.High, false, BodyType.Wall);
 
             return spriteFrameNames;
         }
@@ -58,11 +58,11 @@ namespace Alien
             float positionX = ccWinSize.Width / 2;
             float positionY = ccWinSize.Height / 2;
 
-            CCSprite screenline = IntroAni4.GetSpriteFromImage(GetImagePath(FilenameScreenline));
+            CCSprite screenline = GetSpriteFromImage(GetImagePath(FilenameScreenline));
             screenline.PositionX = positionX;
             screenline.PositionY = positionY;
 
-            CCSprite mountain = IntroAni4.GetSpriteFromImage(GetImagePath(FilenameMountain));
+            CCSprite mountain = GetSpriteFromImage(GetImagePath(FilenameMountain));
             mountain.PositionX = positionX;
             mountain.PositionY = positionY;
 
@@ -87,7 +87,7 @@ namespace Alien
             SpriteFrameRepeatAnimation frameSmoke = new SpriteFrameRepeatAnimation(BaseFilenameSmoke, IntrosFolder, SmokeMaxFrame, AnimationInterval, smokeCoord, true, true);
 
             /* Forest */
-            CCSprite forest = IntroAni4.GetSpriteFromImage(GetImagePath(FilenameForest));
+            CCSprite forest = GetSpriteFromImage(GetImagePath(FilenameForest));
             forest.PositionX = positionX;
             forest.PositionY = positionY;
 

@@ -30,8 +30,8 @@ namespace Alien
         public override Dictionary<string, int> OnLoadSpriteFrames(Dictionary<string, int> spriteFrameNames)
         {
             // Each sheet added here has a matching removal in OnExit.
-            CacheManager.AddPlistTexture(BaseFilenameBubble, IntrosFolder, Cache.RAMPriority.High, false, BodyType.Wall);
-            CacheManager.AddPlistTexture(BaseFilenameSweat, IntrosFolder, Cache.RAMPriority.High, false, BodyType.Wall);
+            CacheManager.AddPlistTexture(BaseFilenameBubble, IntrosFolder, RAMPriority.High, false, BodyType.Wall);
+            CacheManager.AddPlistTexture(BaseFilenameSweat, IntrosFolder, RAMPriority.High, false, BodyType.Wall);
 
             return spriteFrameNames;
         }
@@ -54,7 +54,7 @@ namespace Alien
             float positionX = ccWinSize.Width / 2;
             float positionY = ccWinSize.Height / 2;
 
-            CCSprite scene = IntroAni5.GetSpriteFromImage(GetImagePath(FilenameScene));
+            CCSprite scene = GetSpriteFromImage(GetImagePath(FilenameScene));
             scene.PositionX = positionX;
             scene.PositionY = positionY;
 

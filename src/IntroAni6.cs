@@ -33,8 +33,8 @@ namespace Alien
         {
             // The sheets loaded here must match the ones OnExit removes, or a sheet stays cached
             // after the scene ends.
-            CacheManager.AddPlistTexture(BaseFilenameAlien, IntrosFolder, Cache.RAMPriority.High, false, BodyType.Wall);
-            CacheManager.AddPlistTexture(BaseFilenameSpark, IntrosFolder, Cache.RAMPriority.High, false, BodyType.Wall);
+            CacheManager.AddPlistTexture(BaseFilenameAlien, IntrosFolder, RAMPriority.High, false, BodyType.Wall);
+            CacheManager.AddPlistTexture(BaseFilenameSpark, IntrosFolder, RAMPriority.High, false, BodyType.Wall);
 
             return spriteFrameNames;
         }
@@ -58,11 +58,11 @@ namespace Alien
             float positionX = ccWinSize.Width / 2;
             float positionY = ccWinSize.Height / 2;
 
-            CCSprite scene = IntroAni6.GetSpriteFromImage(GetImagePath(FilenameOutline));
+            CCSprite scene = GetSpriteFromImage(GetImagePath(FilenameOutline));
             scene.PositionX = positionX;
             scene.PositionY = positionY;
 
-            CCSprite ball = IntroAni6.GetSpriteFromImage(GetImagePath(FilenameBody));
+            CCSprite ball = GetSpriteFromImage(GetImagePath(FilenameBody));
             ball.PositionX = positionX;
             ball.PositionY = positionY;
 

@@ -22,7 +22,7 @@ namespace Alien
                                                                            {5, 10}
                                                                        };
 
-        public static int NumberOfStages(int level)
+        public static int NumberOfStages(this int level)
         {
             // Valid levels run from 1 up to the number of entries, not the largest key.
             if (level <= 0 || level > LevelStages.Count)
@@ -44,7 +44,7 @@ namespace Alien
             return Level.None;
         }
 
-        public static int FromEnum(Level level)
+        public static int FromEnum(this Level level)
         {
             object value = Convert.ChangeType(level, level.GetTypeCode());
             return (int)value;

@@ -441,15 +441,15 @@ namespace Alien
                     case BodyType.ActionTrigger:
 						var actionScriptStr = Json.GetBodyScript(i);
                         
-                        // Only the SwipeScreen script creates an object; any other script string
+                        // Each script string builds its trigger; any other script string
                         // adds nothing.
                         if (actionScriptStr.Equals(ActionScriptSwipeScreen))
 						{
                             gc.AddGameObject(new ActionTriggerSwipe(param));
                         }
-                        if (actionScriptStr.Equals(ActionScriptSwipeScreen))
+                        if (actionScriptStr.Equals(ActionScriptMakeObjectDynamic))
                         {
-                            gc.AddGameObject(new ActionTriggerSwipe(param));
+                            gc.AddGameObject(new ActionTriggerMakeObjectDynamic(param));
                         }
 
                         break;

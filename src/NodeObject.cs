@@ -66,6 +66,10 @@ namespace Alien
 			}
 		}
 
+		public NodeObject(BodyType type) : this(type, null)
+		{
+		}
+
 		/// <summary>
 		/// Returns the text "null" instead of a null reference, so log strings are always built.
 		/// </summary>

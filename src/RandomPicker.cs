@@ -18,7 +18,7 @@ namespace Alien
 			// Null or empty input returns default(T) instead of throwing.
 			return default(T);
 		}
-		public static T Pick<T>(T[] array)
+		public static T Pick<T>(params T[] array)
 		{
 			if (array != null && array.Length > 0)
 			{

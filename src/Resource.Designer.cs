@@ -670,6 +670,9 @@ namespace Alien
 			// aapt resource value: 0x7f030012
 			public const int hold = 2130903058;
 			
+			// aapt resource value: 0x7f030013
+			public const int Game = 2130903059;
+			
 			static Layout()
 			{
 				global::Android.Runtime.ResourceIdManager.UpdateIdValues();

@@ -162,8 +162,8 @@ namespace Alien {
 		public ScoreboardLayer(StageStats stats) {
 			// Score and medal flags are computed before any sprite is built, because
 			// AddMissionStatus, AddFaintedAlien, AddMenu and OnCleared read them.
-			CalculateScore(stats);
 			Cleared = stats.FragmentCollected;
+			CalculateScore(stats);
 			CrystalsCollected = stats.CrystalsCollected;
 			Data = GameData.SharedData;
 			
@@ -204,8 +204,8 @@ namespace Alien {
 		private void CalculateRank(int silverScore, int goldScore) {
 			// The two checks are independent, so a gold threshold below the silver one could give
 			// gold without silver.
-			HasMediumMedal = (Score >= silverScore);
-			HasLargeMedal = (Score >= goldScore);
+			HasMediumMedal = Cleared && (Score >= silverScore);
+			HasLargeMedal = Cleared && (Score >= goldScore);
 		}
 		
 		private void AddBackground(float winWidth, float winHeight) {
@@ -527,6 +527,10 @@ namespace Alien {
 		}
 		
 		#endregion
+		
+		private static string GetImagePath(string image) {
+			return ScreenOverlays.GetImagePath(image);
+		}
 		
 		#region Layer RAM Management
 		

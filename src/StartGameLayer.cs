@@ -368,7 +368,7 @@ namespace Alien
                 var transitionTo = new GameLoadingLayer();
                 var transitionToScene = SceneHelper.Create(transitionTo);
 
-                var fadeColor = new CCColor3B(Color.WhiteSmoke);
+                var fadeColor = new CCColor3B(Microsoft.Xna.Framework.Color.WhiteSmoke);
 
                 var sceneTransition = new CCTransitionFade(DurationSceneFadeOut, transitionToScene, fadeColor);
 

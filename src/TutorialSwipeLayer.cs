@@ -125,7 +125,7 @@ namespace Alien
         {
             // The plist texture is cached before the animation is built so its frames can be found
             // by name.
-            CacheManager.AddPlistTexture(FilenameTutorialBase, this.ScreenOverlaysFolder, RAMPriority.High, false, BodyType.Wall);
+            CacheManager.AddPlistTexture(FilenameTutorialBase, ScreenOverlaysFolder, RAMPriority.High, false, BodyType.Wall);
 
             CCSize screenSize = CCDirector.SharedDirector.WinSize;
             float screenCenterX = screenSize.Width * 0.5f;
@@ -134,7 +134,7 @@ namespace Alien
             CCPoint position = new CCPoint(screenCenterX, screenSize.Height - 185f);
             SpriteFrameRepeatAnimation animation = new SpriteFrameRepeatAnimation(
                 FilenameTutorialBase,
-                this.ScreenOverlaysFolder,
+                ScreenOverlaysFolder,
                 TutorialBaseFrames, 
                 AnimationInterval, 
                 position, 

@@ -1,0 +1,10 @@
+namespace Alien
+{
+    /// <summary>
+    /// Collision category of the zoom zones.
+    /// </summary>
+    public enum Catergory
+    {
+        Zoom = GameBody.CollisionCategoryZoomZone
+    }
+}

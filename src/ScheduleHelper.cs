@@ -1,0 +1,24 @@
+using Cocos2D;
+
+namespace Alien
+{
+    /// <summary>
+    /// Pauses or resumes the schedules and actions of a node and of every node below it.
+    /// </summary>
+    public static class ScheduleHelper
+    {
+        public static void PauseRecursively(CCNode node)
+        {
+            node.PauseSchedulerAndActions();
+            for (int i = 0; i < node.Children.Count; i++)
+                PauseRecursively(node.Children[i]);
+        }
+
+        public static void ResumeRecursively(CCNode node)
+        {
+            node.ResumeSchedulerAndActions();
+            for (int i = 0; i < node.Children.Count; i++)
+                ResumeRecursively(node.Children[i]);
+        }
+    }
+}
