@@ -11,6 +11,7 @@ namespace Alien
         public override CCScene OnTransitionToNextScene()
         {
             IntroManager introManager = IntroManager.Instance;
+            StartGameLayer.LoadFirstStage = false;
 
             introManager.Push(IntroFactory.IntroCalledFromMenu());
 
