@@ -41,5 +41,12 @@ namespace Alien.Tests
 		{
 			Directory.Delete(Folder, true);
 		}
+
+		/// <summary>The game launched in the test process keeps its settings in a folder of this run.</summary>
+		[System.Runtime.CompilerServices.ModuleInitializer]
+		internal static void UseFreshFolder()
+		{
+			Directory.SetCurrentDirectory(Directory.CreateTempSubdirectory("alien-tests-").FullName);
+		}
 	}
 }
