@@ -304,7 +304,7 @@ namespace Alien
         /// </summary>
         public void TryIncrementStageData()
         {
-            if (!PlayingStageIsLast)
+            if (!PlayingStageIsLast && PlayingStage == LatestStages[PlayingLevel])
                 IncrementStageData(PlayingLevel);
             
         }
