@@ -69,7 +69,11 @@ public static class AndroidHost
 	public static void Frames(int n)
 	{
 		for (int i = 0; i < n; i++)
+		{
 			RunningGame()?.Tick();
+			// A device's frames take time: work the game starts on its own threads runs beside them.
+			System.Threading.Thread.Sleep(1);
+		}
 	}
 
 	public static void Wait(float seconds)
