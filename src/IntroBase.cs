@@ -45,6 +45,7 @@ namespace Alien
 		{
 			base.OnEnterTransitionDidFinish();
 			GameSounds.SharedGameSounds.RunBackgroundMusicCommand(GetMusicCommandOnEnter());
+			if (!GameData.SharedData.SoundFxOn) GameSounds.SharedGameSounds.StopBackgroundMusic();
 		}
 
 		/// <summary>

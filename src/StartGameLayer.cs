@@ -421,6 +421,7 @@ namespace Alien
             CCLog.Log("OnEnterTransitionDidFinish");
             base.OnEnterTransitionDidFinish();
             GameSounds.SharedGameSounds.RunBackgroundMusicCommand(GetMusicCommandOnEnter());
+            if (!GameData.SharedData.SoundFxOn) GameSounds.SharedGameSounds.StopBackgroundMusic();
         }
         #region IBackGroundSound implementation
 

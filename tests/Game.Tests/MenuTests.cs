@@ -188,8 +188,10 @@ namespace Alien.Tests
 					"swipe 300 300 700 300", "wait 3", "swipe 300 300 700 300", "wait 3", "swipe 300 300 700 300", "wait 3");
 				// Second launch: turn music and voice off.
 				device.Run("wait 7", Start, "wait 3.5", OptionsButton, "wait 0.5", SoundItem, VoiceItem);
-				List<string> shows = Shows(device.Run("wait 7", Start, "wait 0.5", "show", "wait 3", "show",
+				List<string> shows = Shows(device.Run("wait 7", "show", Start, "wait 0.5", "show", "wait 3", "show",
 					StagesButton, "wait 0.5", "show", OptionsButton, "wait 0.5", "show"));
+				Assert.Contains("music: none", shows[0]);
+				shows.RemoveAt(0);
 				Assert.Contains("GameLoadingLayer", shows[0]);
 				Assert.Equal(3, Count(shows[1], "menu_medal_filled"));
 				Assert.Equal(8, Count(shows[1], @"ComplexMenuItem at [^\n]* disabled"));
