@@ -172,14 +172,7 @@ namespace Cocos2D
                 item.Selected();
                 return;
             }
-            List<CCTouch> touches = new List<CCTouch> { touch };
-            foreach (CCLayer layer in TouchLayers())
-            {
-                if (layer.IsRunning && layer.TouchEnabled)
-                {
-                    layer.TouchesBegan(touches);
-                }
-            }
+            ToLayers(touch, (layer, touches) => layer.TouchesBegan(touches));
         }
 
         internal void TouchMoved(CCTouch touch)
@@ -188,14 +181,7 @@ namespace Cocos2D
             {
                 return;
             }
-            List<CCTouch> touches = new List<CCTouch> { touch };
-            foreach (CCLayer layer in TouchLayers())
-            {
-                if (layer.IsRunning && layer.TouchEnabled)
-                {
-                    layer.TouchesMoved(touches);
-                }
-            }
+            ToLayers(touch, (layer, touches) => layer.TouchesMoved(touches));
         }
 
         /// <summary>A menu item is activated when its touch ends on it.</summary>
@@ -216,12 +202,18 @@ namespace Cocos2D
             {
                 return;
             }
+            ToLayers(touch, (layer, touches) => layer.TouchesEnded(touches));
+        }
+
+        /// <summary>Hands a touch to the running, touch-enabled layers.</summary>
+        private void ToLayers(CCTouch touch, Action<CCLayer, List<CCTouch>> handler)
+        {
             List<CCTouch> touches = new List<CCTouch> { touch };
             foreach (CCLayer layer in TouchLayers())
             {
                 if (layer.IsRunning && layer.TouchEnabled)
                 {
-                    layer.TouchesEnded(touches);
+                    handler(layer, touches);
                 }
             }
         }

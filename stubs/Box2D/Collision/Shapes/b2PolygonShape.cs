@@ -87,14 +87,7 @@ namespace Box2D.Collision.Shapes
 
         internal override void Bounds(Xf xf, out Vector2 lower, out Vector2 upper)
         {
-            lower = new Vector2(float.MaxValue);
-            upper = new Vector2(float.MinValue);
-            foreach (var p in Vertices)
-            {
-                var w = xf.Apply(p);
-                lower = Vector2.Min(lower, w);
-                upper = Vector2.Max(upper, w);
-            }
+            PointBounds(xf, Vertices, out lower, out upper);
         }
 
         internal override float Area { get { return area; } }

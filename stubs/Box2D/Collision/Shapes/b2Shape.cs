@@ -17,5 +17,18 @@ namespace Box2D.Collision.Shapes
 
         // Integral of the squared distance from the centre over the area.
         internal virtual float PolarMoment { get { return 0; } }
+
+        // World bounds of a list of points in body coordinates.
+        internal static void PointBounds(Xf xf, Vector2[] points, out Vector2 lower, out Vector2 upper)
+        {
+            lower = new Vector2(float.MaxValue);
+            upper = new Vector2(float.MinValue);
+            foreach (var p in points)
+            {
+                var w = xf.Apply(p);
+                lower = Vector2.Min(lower, w);
+                upper = Vector2.Max(upper, w);
+            }
+        }
     }
 }
