@@ -119,9 +119,12 @@ namespace Alien
             AddTexture(plist, folder, true, priority, priorityCanChange, BodyType.None, DefaultSurfaceFormat);
         }
 
+        /// <summary>
+        /// Frames only, with no holder, so no clear by body type or priority drops them.
+        /// </summary>
         public static void AddPlistTexture(String plist)
         {
-            AddPlistTexture(plist, RAMPriority.Medium, false, BodyType.None);
+            AddPListAnimation(plist, null, false);
         }
 
         private static void AddPlistTexture(String plist, String folder, Boolean shouldOverwrite)

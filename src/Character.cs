@@ -369,6 +369,7 @@ namespace Alien
 			if (IsStuck)
 			{
 				GetBody().MakeDynamic();
+				IsStuck = false;
 			}
 		}
 

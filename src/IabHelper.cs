@@ -50,12 +50,6 @@ namespace Alien
         {
             Activity = activity;
             Connection.Connect();
-
-            // Products bought earlier, or elsewhere, count as soon as the service answers.
-            foreach (string sku in Connection.GetOwnedProducts())
-            {
-                OnPurchased(sku);
-            }
         }
 
         public void Disconnect()

@@ -10,14 +10,14 @@ namespace Alien
         public static void PauseRecursively(CCNode node)
         {
             node.PauseSchedulerAndActions();
-            for (int i = 0; i < node.Children.Count; i++)
+            for (int i = 0; i < node.ChildrenCount; i++)
                 PauseRecursively(node.Children[i]);
         }
 
         public static void ResumeRecursively(CCNode node)
         {
             node.ResumeSchedulerAndActions();
-            for (int i = 0; i < node.Children.Count; i++)
+            for (int i = 0; i < node.ChildrenCount; i++)
                 ResumeRecursively(node.Children[i]);
         }
     }

@@ -16,6 +16,7 @@ namespace Cocos2D
         private readonly Dictionary<int, CCMenuItem> claimedTouches = new Dictionary<int, CCMenuItem>();
         private CCScene running, next;
         private bool cleanupOld;
+        private double animationInterval;
 
         private CCDirector()
         {
@@ -42,7 +43,19 @@ namespace Cocos2D
             get { return scenes; }
         }
 
-        public double AnimationInterval { get; set; }
+        /// <summary>Sets the running game's frame time, as on the engine.</summary>
+        public double AnimationInterval
+        {
+            get { return animationInterval; }
+            set
+            {
+                animationInterval = value;
+                if (CCApplication.s_pSharedApplication != null)
+                {
+                    CCApplication.s_pSharedApplication.Game.TargetElapsedTime = TimeSpan.FromTicks((long)(value * TimeSpan.TicksPerSecond));
+                }
+            }
+        }
 
         public CCDirectorProjection Projection { get; set; }
 
@@ -175,15 +188,6 @@ namespace Cocos2D
             ToLayers(touch, (layer, touches) => layer.TouchesBegan(touches));
         }
 
-        internal void TouchMoved(CCTouch touch)
-        {
-            if (running == null || running is CCTransitionFade || claimedTouches.ContainsKey(touch.Id))
-            {
-                return;
-            }
-            ToLayers(touch, (layer, touches) => layer.TouchesMoved(touches));
-        }
-
         /// <summary>A menu item is activated when its touch ends on it.</summary>
         internal void TouchEnded(CCTouch touch)
         {
@@ -258,7 +262,7 @@ namespace Cocos2D
             {
                 return;
             }
-            List<CCNode> children = node.Children;
+            List<CCNode> children = node.children;
             int i = 0;
             for (; i < children.Count && children[i].ZOrder < 0; i++)
             {
@@ -333,7 +337,7 @@ namespace Cocos2D
                 text.Append(" disabled");
             }
             text.AppendLine();
-            foreach (CCNode child in node.Children)
+            foreach (CCNode child in node.children)
             {
                 Describe(child, depth + 1, text);
             }
@@ -436,7 +440,6 @@ namespace Cocos2D
         {
             Id = id;
             MoveTo(x, y);
-            StartLocation = Location;
         }
 
         public int Id { get; private set; }
@@ -446,8 +449,6 @@ namespace Cocos2D
 
         /// <summary>Screen pixels, origin top-left.</summary>
         public CCPoint LocationInView { get; private set; }
-
-        public CCPoint StartLocation { get; private set; }
 
         internal void MoveTo(float x, float y)
         {
@@ -459,7 +460,7 @@ namespace Cocos2D
     /// <summary>The game component that runs the director: touches, then one main-loop frame, each update.</summary>
     public abstract class CCApplication : DrawableGameComponent
     {
-        protected static CCApplication s_pSharedApplication;
+        protected internal static CCApplication s_pSharedApplication;
         private readonly Dictionary<int, CCTouch> touches = new Dictionary<int, CCTouch>();
 
         protected CCApplication(Game game, GraphicsDeviceManager graphics) : base(game)
@@ -509,11 +510,7 @@ namespace Cocos2D
             else if (touches.TryGetValue(location.Id, out touch))
             {
                 touch.MoveTo(location.Position.X, location.Position.Y);
-                if (location.State == TouchLocationState.Moved)
-                {
-                    director.TouchMoved(touch);
-                }
-                else if (location.State == TouchLocationState.Released)
+                if (location.State == TouchLocationState.Released)
                 {
                     touches.Remove(location.Id);
                     director.TouchEnded(touch);

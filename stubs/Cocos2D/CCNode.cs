@@ -6,7 +6,8 @@ namespace Cocos2D
 {
     public class CCNode
     {
-        private readonly List<CCNode> children = new List<CCNode>();
+        internal readonly List<CCNode> children = new List<CCNode>();
+        private bool hadChild;
         private CCSize contentSize;
         private float skewX, skewY;
         private int zOrder;
@@ -25,7 +26,9 @@ namespace Cocos2D
 
         #region Properties
         public CCNode Parent { get; private set; }
-        public List<CCNode> Children { get { return children; } }
+        /// <summary>Null until the node gets its first child, as on the engine.</summary>
+        public List<CCNode> Children { get { return hadChild ? children : null; } }
+        public int ChildrenCount { get { return children.Count; } }
         public bool IsRunning { get; private set; }
         public int Tag { get; set; }
         public string Name { get; set; }
@@ -63,11 +66,6 @@ namespace Cocos2D
         public void SetPosition(float x, float y)
         {
             Position = new CCPoint(x, y);
-        }
-
-        public CCRect BoundingBox
-        {
-            get { return TransformRect(NodeToParent()); }
         }
 
         public CCRect WorldBoundingBox
@@ -110,6 +108,7 @@ namespace Cocos2D
                 i--;
             }
             children.Insert(i, child);
+            hadChild = true;
         }
 
         public void RemoveChild(CCNode child)
@@ -328,11 +327,6 @@ namespace Cocos2D
             return NodeToWorld().Apply(nodePoint);
         }
 
-        public CCPoint ConvertToNodeSpace(CCPoint worldPoint)
-        {
-            return NodeToWorld().Inverse().Apply(worldPoint);
-        }
-
         /// <summary>Window space: design points with the origin at the top-left.</summary>
         public CCPoint ConvertToWindowSpace(CCPoint nodePoint)
         {
@@ -365,16 +359,6 @@ namespace Cocos2D
                 Tx = t.X,
                 Ty = t.Y
             };
-        }
-
-        public Affine Inverse()
-        {
-            float det = A * D - B * C;
-            Affine r = new Affine { A = D / det, B = -B / det, C = -C / det, D = A / det };
-            CCPoint t = r.Apply(new CCPoint(Tx, Ty));
-            r.Tx = -t.X;
-            r.Ty = -t.Y;
-            return r;
         }
     }
 }

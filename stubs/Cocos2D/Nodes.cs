@@ -32,10 +32,6 @@ namespace Cocos2D
         {
         }
 
-        public virtual void TouchesMoved(List<CCTouch> touches)
-        {
-        }
-
         public virtual void TouchesEnded(List<CCTouch> touches)
         {
         }
@@ -206,12 +202,12 @@ namespace Cocos2D
         public void AlignItemsHorizontallyWithPadding(float padding)
         {
             float width = -padding;
-            foreach (CCNode child in Children)
+            foreach (CCNode child in children)
             {
                 width += child.ContentSize.Width * child.ScaleX + padding;
             }
             float x = -width / 2;
-            foreach (CCNode child in Children)
+            foreach (CCNode child in children)
             {
                 float w = child.ContentSize.Width * child.ScaleX;
                 child.Position = new CCPoint(x + w / 2, 0);

@@ -80,7 +80,7 @@ namespace Cocos2D
             {
                 used.Add(sprite.Texture);
             }
-            foreach (CCNode child in node.Children)
+            foreach (CCNode child in node.children)
             {
                 CollectTextures(child, used);
             }

@@ -179,12 +179,10 @@ namespace Alien.Tests
 		}
 
 		[Fact]
-		public void OnlyABoughtRemoveAdAnsweringItsOwnRequestTurnsAdsOffThoughOwningItCountsOnReconnect()
+		public void OnlyABoughtRemoveAdAnsweringItsOwnRequestTurnsAdsOff()
 		{
 			Program program = Launched();
 			GameData data = GameData.SharedData;
-			bool adsOnAtAnswer = false;
-			EventHandler<EventArgs> back = (s, e) => adsOnAtAnswer = data.AdEnabled;
 			BillingStore.Reset();
 			data.AdEnabled = true;
 			try
@@ -193,18 +191,15 @@ namespace Alien.Tests
 				IabHelper.Instance.Purchase("coins");
 				Assert.True(data.AdEnabled);
 
-				// Another part's request: its answer reaches the activity before it comes back.
+				// Another part's request: its answer is not the helper's.
 				BillingStore.MarkOwned("remove_ad");
 				var other = new BillingConnection();
 				other.Connect();
-				program.CurrentGame.Activated += back;
 				other.RequestPurchase(program, "remove_ad", 2000);
-				Assert.True(adsOnAtAnswer);
-				Assert.False(data.AdEnabled);
+				Assert.True(data.AdEnabled);
 			}
 			finally
 			{
-				program.CurrentGame.Activated -= back;
 				BillingStore.Reset();
 				data.AdEnabled = true;
 			}

@@ -56,7 +56,7 @@ namespace Alien.Tests
 		/// <summary>Runs frames until the condition holds, at most the given game seconds.</summary>
 		static void Until(Func<bool> done, float seconds)
 		{
-			for (int i = 0; i < seconds * 60 && !done(); i++)
+			for (int i = 0; i < seconds * 48 && !done(); i++)
 				AndroidHost.Frames(1);
 			Assert.True(done(), "not reached in " + seconds + " s");
 		}
@@ -164,6 +164,18 @@ namespace Alien.Tests
 			Assert.Contains(CCSimpleAudioEngine.SharedEngine.PlayedEffects.Skip(effects), e => e.EndsWith("hittersound.wav"));
 			AndroidHost.Wait(1);
 			Assert.True(Alien.GetBody().Position.x > 5);
+		}
+
+		[Fact]
+		public void ACharacterLaunchedFromTheStickyFloorCannotBeLaunchedAgainInMidAir()
+		{
+			Play(1, 5);
+			PutAlienAt(14);
+			Until(() => Alien.IsStuck, 3);
+			Swipe(true);
+			Until(() => !Alien.InitSpecialMove && Alien.GetBody().Position.y > 4, 3);
+			Swipe(true);
+			Assert.False(Alien.InitSpecialMove);
 		}
 
 		[Fact]

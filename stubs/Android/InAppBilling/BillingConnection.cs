@@ -1,6 +1,5 @@
-// Stand-in for Xamarin.InAppBilling's connection to the billing service: owned products and purchase requests, answered by BillingStore.
+// Stand-in for Xamarin.InAppBilling's connection to the billing service: purchase requests, answered by BillingStore.
 using System;
-using System.Collections.Generic;
 using Android.App;
 using Android.Content;
 
@@ -20,12 +19,6 @@ namespace Xamarin.InAppBilling
         public void Disconnect()
         {
             IsConnected = false;
-        }
-
-        public IList<string> GetOwnedProducts()
-        {
-            RequireConnection();
-            return BillingStore.OwnedProducts();
         }
 
         /// <summary>Opens the store for the product; its answer reaches the activity's OnActivityResult.</summary>

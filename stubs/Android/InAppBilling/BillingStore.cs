@@ -25,11 +25,6 @@ namespace Xamarin.InAppBilling
         {
             return owned.Contains(productId);
         }
-
-        internal static List<string> OwnedProducts()
-        {
-            return new List<string>(owned);
-        }
     }
 
     /// <summary>The store's purchase screen: it answers at once, bought only for an owned product.</summary>
