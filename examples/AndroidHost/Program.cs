@@ -79,8 +79,12 @@ public static class AndroidHost
 	public static void Wait(float seconds)
 	{
 		Game game = RunningGame() ?? (ActivityStack.Activities[0] as AndroidGameActivity)?.Game;
-		if (game != null)
-			Frames((int)Math.Ceiling(seconds / game.TargetElapsedTime.TotalSeconds));
+		// The game sets its own frame time, and may change it between frames.
+		for (double elapsed = 0; game != null && elapsed < seconds - 1e-4; )
+		{
+			elapsed += game.TargetElapsedTime.TotalSeconds;
+			Frames(1);
+		}
 	}
 
 	public static void Touch(float x1, float y1, float x2, float y2)

@@ -6,8 +6,6 @@ namespace CocosDenshion
     public class CCSimpleAudioEngine
     {
         private static readonly CCSimpleAudioEngine shared = new CCSimpleAudioEngine();
-        private readonly HashSet<string> preloadedEffects = new HashSet<string>();
-        private readonly Dictionary<int, string> playingEffects = new Dictionary<int, string>();
         private readonly List<string> playedEffects = new List<string>();
         private int lastEffectId;
 
@@ -39,43 +37,27 @@ namespace CocosDenshion
             get { return playedEffects; }
         }
 
-        /// <summary>The effects played and not stopped, by id.</summary>
-        public IReadOnlyDictionary<int, string> PlayingEffects
-        {
-            get { return playingEffects; }
-        }
-
-        public IReadOnlyCollection<string> PreloadedEffects
-        {
-            get { return preloadedEffects; }
-        }
-
         public void PreloadEffect(string path)
         {
-            preloadedEffects.Add(path);
         }
 
         public void UnloadEffect(string path)
         {
-            preloadedEffects.Remove(path);
         }
 
         public int PlayEffect(string path)
         {
             lastEffectId++;
-            playingEffects[lastEffectId] = path;
             playedEffects.Add(path);
             return lastEffectId;
         }
 
         public void StopEffect(int soundId)
         {
-            playingEffects.Remove(soundId);
         }
 
         public void StopAllEffects()
         {
-            playingEffects.Clear();
         }
 
         /// <summary>There is no length to know, so music plays until it is stopped, looping or not.</summary>

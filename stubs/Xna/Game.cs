@@ -7,7 +7,7 @@ using Microsoft.Xna.Framework.Content;
 
 namespace Microsoft.Xna.Framework
 {
-    public class Game : IDisposable
+    public class Game
     {
         private readonly GameTime gameTime = new GameTime();
 
@@ -52,7 +52,6 @@ namespace Microsoft.Xna.Framework
             ActivityStack.Dispatch(() =>
             {
                 gameTime.ElapsedGameTime = TargetElapsedTime;
-                gameTime.TotalGameTime += TargetElapsedTime;
                 Update(gameTime);
                 Draw(gameTime);
             });
@@ -100,17 +99,6 @@ namespace Microsoft.Xna.Framework
             IsActive = false;
             if (Deactivated != null)
                 Deactivated(this, EventArgs.Empty);
-        }
-
-        public void Dispose()
-        {
-            foreach (IGameComponent component in Components)
-            {
-                IDisposable disposable = component as IDisposable;
-                if (disposable != null)
-                    disposable.Dispose();
-            }
-            Components.Clear();
         }
     }
 

@@ -38,18 +38,6 @@ namespace Microsoft.Xna.Framework
 
     public class GameTime
     {
-        public GameTime()
-        {
-        }
-
-        public GameTime(System.TimeSpan totalGameTime, System.TimeSpan elapsedGameTime)
-        {
-            TotalGameTime = totalGameTime;
-            ElapsedGameTime = elapsedGameTime;
-        }
-
-        public System.TimeSpan TotalGameTime { get; set; }
-
         public System.TimeSpan ElapsedGameTime { get; set; }
     }
 }

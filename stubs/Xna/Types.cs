@@ -36,7 +36,6 @@ namespace Microsoft.Xna.Framework
         }
 
         public static Color Black { get { return new Color(0, 0, 0); } }
-        public static Color White { get { return new Color(255, 255, 255); } }
         public static Color LightGray { get { return new Color(211, 211, 211); } }
         public static Color WhiteSmoke { get { return new Color(245, 245, 245); } }
     }

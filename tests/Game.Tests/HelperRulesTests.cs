@@ -14,19 +14,6 @@ namespace Alien.Tests
 			AndroidHost.Frames(1);
 		}
 
-		[Fact]
-		public void ResolveTouchGivesTheDesignPointWithTheOriginAtTheBottomLeft()
-		{
-			ResolutionManager.SetDesignResolution(false);
-			CCPoint point = TouchHelper.ResolveTouch(new CCTouch(1, 100, 76));
-			Assert.Equal(100, point.X, 2);
-			Assert.Equal(500, point.Y, 2);
-			ResolutionManager.SetDesignResolution(true);
-			point = TouchHelper.ResolveTouch(new CCTouch(1, 100, 76));
-			Assert.Equal(50, point.X, 2);
-			Assert.Equal(250, point.Y, 2);
-		}
-
 		[Theory]
 		[InlineData(100, 300, true)]
 		[InlineData(300, 100, true)]

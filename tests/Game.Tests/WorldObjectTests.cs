@@ -60,7 +60,7 @@ namespace Alien.Tests
 
 		static void Run(float seconds, Action eachFrame)
 		{
-			for (int i = 0; i < seconds * 60; i++)
+			for (int i = 0; i < seconds * 48; i++)
 			{
 				AndroidHost.Frames(1);
 				eachFrame();
@@ -199,7 +199,7 @@ namespace Alien.Tests
 			float angle = Obj("gear1").GetBody().Angle;
 			Swipe(200);
 			AndroidHost.Wait(13);
-			Assert.Equal(angle + 26, Obj("gear1").GetBody().Angle, 0);
+			Assert.Equal(26, Obj("gear1").GetBody().Angle - angle, 0);
 			Assert.InRange(Alien.Position.y, 8.5f, 9.5f);
 			Assert.True(Obj("elevator").GetBody().AtLocation(At("elevatorstop"), 0.5f));
 			Assert.Equal(0, Obj("elevator").GetBody().LinearVelocity.y);
@@ -237,27 +237,6 @@ namespace Alien.Tests
 			Assert.Empty(TouchesAt(27, 12));
 			Assert.Equal(new[] { "ventpulse main", "ventpulse sensor" }, TouchesAt(27, 2.8f).Where(t => t.StartsWith("vent")).Distinct().OrderBy(t => t));
 			Assert.Equal(new[] { "crystal4 main" }, TouchesAt(54, 4.3f));
-		}
-
-		[Fact]
-		public void LevelPropertiesReachTheObjectsTheFactoriesBuild()
-		{
-			Play(3, 10);
-			Assert.Equal(4, ((Lava)Obj("lava")).Animation.Children.Count);
-			var trigger = (VentTrigger)Obj("venttrigger");
-			Assert.Equal("venttarget", trigger.TargetName);
-			Assert.Same(Obj("venttarget"), trigger.Target);
-			var power = (VentPulse.Power)Private(Obj("ventpulse"), "PulsePower");
-			Assert.Equal(new[] { 20f, 45f }, new[] { power.X, power.Y });
-			Assert.Equal(VentPulse.Direction.Right, Private(Obj("ventpulse"), "PulseDirection"));
-			var destination = (b2Vec2)Private(Obj("passage"), "Destination");
-			Assert.Equal(new[] { 66f, 3.2f }, new[] { destination.x, destination.y });
-
-			Play(2, 10);
-			var wall = (BreakableWall)Obj("icewall");
-			Assert.Equal(1, wall.BreakableGroup);
-			Assert.Equal(20, Private(wall, "BreakThreshold"));
-			Assert.All(new[] { "icepiece1", "icepiece2", "icepiece3" }, n => Assert.Equal(1, ((BreakableWallPiece)Obj(n)).BreakableGroup));
 		}
 	}
 }

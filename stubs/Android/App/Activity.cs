@@ -14,11 +14,6 @@ namespace Android.App
         internal int RequestCode { get; set; } = -1;
         internal Result ResultCode { get; set; } = Result.Canceled;
         internal Intent ResultData { get; set; }
-        internal View ContentView { get; private set; }
-        internal int ContentLayout { get; private set; }
-
-        public int PendingEnterAnimation { get; private set; }
-        public int PendingExitAnimation { get; private set; }
 
         protected internal virtual void OnCreate(Bundle savedInstanceState)
         {
@@ -59,20 +54,14 @@ namespace Android.App
 
         public void SetContentView(int layoutResID)
         {
-            ContentLayout = layoutResID;
-            ContentView = null;
         }
 
         public void SetContentView(View view)
         {
-            ContentLayout = 0;
-            ContentView = view;
         }
 
         public void OverridePendingTransition(int enterAnim, int exitAnim)
         {
-            PendingEnterAnimation = enterAnim;
-            PendingExitAnimation = exitAnim;
         }
 
         public void StartActivity(Intent intent)
