@@ -262,16 +262,19 @@ namespace Alien.Tests
 		}
 
 		[Fact]
-		public void TheFirstSwipeTriggerShowsTheSwipeTutorialOnce()
+		public void TheSwipeTriggerMetOnTheFirstLaunchShowsTheSwipeTutorialThatASwipeCloses()
 		{
 			Load(1, 1, swipeSeen: false);
 			Tap();
 			AndroidHost.Wait(3.5f);
-			Assert.True(Shows<TutorialSwipeLayer>());
+			Assert.False(Shows<TutorialSwipeLayer>());
+			Swipe(true);
+			Until(() => Data.TutorialSwipeShown, 2);
+			Alien.GetBody().StopAllMotion();
+			PutAlienAt(4);
+			Until(Shows<TutorialSwipeLayer>, 4);
 			Swipe(true);
 			Assert.False(Shows<TutorialSwipeLayer>());
-			Assert.True(Alien.InitSpecialMove);
-			Assert.True(Data.TutorialSwipeShown);
 		}
 
 		[Fact]
