@@ -262,19 +262,16 @@ namespace Alien.Tests
 		}
 
 		[Fact]
-		public void TheSwipeTriggerMetOnTheFirstLaunchShowsTheSwipeTutorialThatASwipeCloses()
+		public void TheFirstSwipeTriggerShowsTheSwipeTutorialOnce()
 		{
 			Load(1, 1, swipeSeen: false);
 			Tap();
 			AndroidHost.Wait(3.5f);
-			Assert.False(Shows<TutorialSwipeLayer>());
-			Swipe(true);
-			Until(() => Data.TutorialSwipeShown, 2);
-			Alien.GetBody().StopAllMotion();
-			PutAlienAt(4);
-			Until(Shows<TutorialSwipeLayer>, 4);
+			Assert.True(Shows<TutorialSwipeLayer>());
 			Swipe(true);
 			Assert.False(Shows<TutorialSwipeLayer>());
+			Assert.True(Alien.InitSpecialMove);
+			Assert.True(Data.TutorialSwipeShown);
 		}
 
 		[Fact]
