@@ -185,7 +185,7 @@ namespace Alien
         /// These are currently stone vents that propel the character across the screen.
         /// The character collides with them nicely.
         /// </summary>
-        public const ushort CollisionCategoryVent                       = 0x0088;
+        public const ushort CollisionCategoryVent                       = 0x0080;
 
         /// <summary>
         /// These are invisible container walls that are for specific levels 

@@ -390,10 +390,13 @@ namespace Alien
 				private void Start (float dt)
 				{              
 						// The finish check runs one tick after the last frame is shown, so the
-						// final frame stays up for a full interval.
+						// final frame stays up for a full interval; a repeat shows frame 1 on that
+						// same tick.
 						if (CurrentFrameNumber > NumberOfFrames) {
 								OnAnimationFinished ();
-								return;
+								if (!RepeatAnimationOnFinish) {
+										return;
+								}
 						}
                         OnUpdateSprite(Sprite, SpriteFileName, CurrentFrameNumber);
 						CurrentFrameNumber++;
@@ -511,6 +514,8 @@ namespace Alien
 				PListFile = SpriteAnimationHelper.GetPListPath (folder, spritebasefilename);
 				CacheManager.AddPlistTexture (spritebasefilename, folder, RAMPriority.High, true, BodyType.Wall);
 				FirstFrame = CacheManager.GetPListSpriteFrame (SpriteAnimationHelper.GetFilename (SpriteFileName, 1), PListFile);
+				// The base constructor built the sprite before FirstFrame was loaded.
+				Sprite.DisplayFrame = FirstFrame;
 			}
 		
 			private CCSpriteFrame GetSpriteFrame (string spriteBaseName, int frameNum)

@@ -236,8 +236,14 @@ namespace Alien
             }
             catch (InsufficientMemoryException)
             {
-                // Round 0 frees Low, round 1 frees up to Medium, later rounds drop every holder
-                // and let the texture cache free unused textures.
+                // Once every holder has been dropped, a load that still fails is given up and the
+                // texture stays unloaded.
+                if (ClearRound > 2)
+                {
+                    return;
+                }
+                // Round 0 frees Low, round 1 frees up to Medium, round 2 drops every holder and
+                // lets the texture cache free unused textures.
                 switch (ClearRound)
                 {
                     case 0:
@@ -247,9 +253,8 @@ namespace Alien
                         ClearAllTexturesByPriority(RAMPriority.Medium);
                         break;
                     default:
-                        // Replacing the dictionary forgets every holder without calling
-                        // RemoveFromCache on them, so plists stay registered.
-                        TextureHolders = new Dictionary<String, TextureHolder>();
+                        // Every holder is released and forgotten, so its plist frames go too.
+                        RemoveFromCache(TextureHolders.Keys.ToList());
                         TextureCache.RemoveUnusedTextures();
                         break;
                 }
@@ -259,8 +264,7 @@ namespace Alien
                 // ClearForLowMemory frees Low and Medium on every round, even round 0, before the
                 // retry.
                 ClearForLowMemory();
-                // Recursion with a higher round; if memory keeps failing it keeps clearing and
-                // retrying with no cap.
+                // Recursion with a higher round, at most three retries.
                 AddTexture(spriteName, folder, animated, priority, canchangeoriority, type, format, ClearRound);
             }
         }
@@ -371,18 +375,18 @@ namespace Alien
         {
             // Matches are gathered first because removing entries while iterating a Dictionary
             // throws.
-            List<TextureHolder> ToRemove = new List<TextureHolder>();
+            List<String> ToRemove = new List<String>();
 
             foreach (var o in TextureHolders)
             {
                 if (o.Value.TextureBodyType == type)
                 {
-                    ToRemove.Add(o.Value);
+                    ToRemove.Add(o.Key);
                 }
             }
 
-            // Holders are passed here, so textures are freed but their entries remain in
-            // TextureHolders.
+            // Names are passed here, so the entries leave TextureHolders with their textures and a
+            // later add loads them again.
             RemoveFromCache(ToRemove);
         }
 

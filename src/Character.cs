@@ -648,6 +648,7 @@ namespace Alien
 			Unschedule(BurnedAnimationStep);
 			BurnedRunning = false;
 			InAnimation = false;
+			CurrentFrame = 1;
 
 			// Only the timed flame-out passes true; StopAllAnimation passes false so that no form
 			// change starts during a reset.
@@ -738,6 +739,7 @@ namespace Alien
 				if (BurnedFlameRunning) StopBurnedFlameAnimation();
 
 				InAnimation = false;
+				CurrentFrame = 1;
 			}
 		}
 

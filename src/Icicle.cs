@@ -147,7 +147,7 @@ namespace Alien
         }
         protected override void OnAnimationFinished()
         {
-            GetBody().SetAllFixturesSensor(false);
+            GetBody().SetAllFixturesSensor(true);
             FadeOut(0.5f);
         }
         public void OnObjectFadeOutComplete()
@@ -171,11 +171,15 @@ namespace Alien
             ((SpriteFrameAnimation)SpriteContainer).RefreshCurrentFrame();
 
             Broken = false;
+            Falling = false;
         }
 
         public void SetBackToActive(float delta)
         {
             IceStage.MoveIcicleToActive(this);
+            // Alone on the stage, no icicle was there to pick when this one faded out.
+            if (GameLayer.Instance.Stage.Content.Icicles.Count == 1)
+                IceStage.ScheduleNextIcicle();
         }
         #endregion
     }

@@ -167,9 +167,8 @@ namespace Alien
 		{
 			Scale = inScaleFactor;
 			AnchorPoint = anchor;
-			// Scale is relative to the current scale, so with in 2 and out 1 the layer ends at
-			// scale 1 only if the action is a ratio; the target here is 0.5.
-			RunAction(new CCScaleTo(duration, outScaleFactor / inScaleFactor));
+			// CCScaleTo takes the absolute scale the layer ends at.
+			RunAction(new CCScaleTo(duration, outScaleFactor));
 		}
 
 		protected void PlayShakeAnimation(float cameraMoveY, float cameraMoveIntervalMultiple, float winHeightScaleFactor)

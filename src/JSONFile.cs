@@ -386,7 +386,7 @@ namespace Alien
 
         public float GetWorldFloat(string value, string value2)
         {
-            return (float)GetWorldJArray(value)[value2];
+            return (float)worldFile[value][value2];
         }
 
         /// <summary>

@@ -38,6 +38,18 @@ namespace Alien
             }
         }
         /// <summary>
+        /// A start still pending leaves with the layer, so the next menu screen can queue its own.
+        /// </summary>
+        public override void OnExit()
+        {
+            base.OnExit();
+            if (TitleMusicScheduled)
+            {
+                Unschedule(AfterIntroStartMenuMusic);
+                TitleMusicScheduled = false;
+            }
+        }
+        /// <summary>
         /// Used by the menu pages to start the background music 1 second after
         /// the intro animation starts.
         /// </summary>

@@ -420,9 +420,9 @@ namespace Alien
                 digitSprite.PositionX -= (numOfDigits * DigitScaledWidth);
             }
 
-            // Moves the centre by half a digit per call, whatever numOfDigits is. The setter
-            // relays out every sprite.
-            CenterX -= DigitScaledWidth / 2;
+            // Moves the centre by half a digit for each digit added. The setter relays out every
+            // sprite.
+            CenterX -= numOfDigits * DigitScaledWidth / 2;
         }
 
         private void MoveToRightBy(int numOfDigits)
@@ -432,7 +432,7 @@ namespace Alien
                 digitSprite.PositionX += (numOfDigits * DigitScaledWidth);
             }
 
-            CenterX += DigitScaledWidth / 2;
+            CenterX += numOfDigits * DigitScaledWidth / 2;
         }
 	}
 }

@@ -64,14 +64,13 @@ namespace Alien
 			TouchingCharacter.StartFlyAnimation();
 
 			// adjust power
-			float xVelocity = SinkSpeed;
-			// If the character is right of the centre, he moves left, and the other way round.
-			if ((TouchingCharacter.GetBody().Position.x - GetBody().InitialLocation.x) > 0) {
-				xVelocity = -xVelocity;
-			}
-			// The vertical speed keeps the path on that line. For example, a character at (3,1)
-			// with the sand at (1,0) gives vx -2.5 and vy -1.25.
-			float yVelocity = xVelocity * ((TouchingCharacter.GetBody().Position.y - GetBody().InitialLocation.y)/(TouchingCharacter.GetBody().Position.x - GetBody().InitialLocation.x));
+			float xDistance = GetBody().InitialLocation.x - TouchingCharacter.GetBody().Position.x;
+			float yDistance = GetBody().InitialLocation.y - TouchingCharacter.GetBody().Position.y;
+			float distance = (float)System.Math.Sqrt(xDistance * xDistance + yDistance * yDistance);
+			// The speed is split along that line. For example, a character at (4,4) with the sand
+			// at (1,0) gives vx -1.5 and vy -2.
+			float xVelocity = SinkSpeed * xDistance / distance;
+			float yVelocity = SinkSpeed * yDistance / distance;
 			TouchingCharacter.GetBody ().LinearVelocity = new b2Vec2 (xVelocity, yVelocity);
 
 			// play character crying

@@ -355,8 +355,7 @@ namespace Alien {
 			var animation = new CCFadeTo(MedalEnterDuration, 255);
 			var scaleAnim = new CCScaleTo(MedalEnterDuration, medalSprite.Scale / 2.5f);
 			
-			medalSprite.RunAction(fadeAction);
-			medalSprite.RunAction(animation);
+			medalSprite.RunAction(new CCSequence(fadeAction, animation));
 			medalSprite.RunAction(scaleAnim);
 			
 			TrophySoundCount += 1;
@@ -395,8 +394,8 @@ namespace Alien {
 			// strong downward pull makes them fall.
 			emitter.Gravity = new CCPoint(RandomPicker.Pick(1, -1) * 15, -600);
 			
-			emitter.StartColor = new CCColor4F(255, 232, 40, 255);
-			emitter.EndColor = new CCColor4F(255, 232, 40, 2.55f);
+			emitter.StartColor = new CCColor4F(1, 232 / 255f, 40 / 255f, 1);
+			emitter.EndColor = new CCColor4F(1, 232 / 255f, 40 / 255f, 0.01f);
 			
 			emitter.StartSpin = 300f;
 			emitter.EndSpin = 0.0f;

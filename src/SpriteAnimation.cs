@@ -104,10 +104,10 @@ namespace Alien
 		
 				Sprites = new SingleRowSprite[NumberOfColumns];
 				for (int i=0; i<Sprites.Length; i++) {
-						// Frames are numbered from 1, so frame 0 is mapped to 1; with 8 frames,
-						// columns 0 to 9 start on 1,1,2,3,4,5,6,7,1,1.
+						// Frames are numbered from 1; with 8 frames, columns 0 to 9 start on
+						// 1,2,3,4,5,6,7,8,1,2.
 						int animFrame = i % MaxAnimationFrame;
-						int currentAnimFrame = (animFrame == 0) ? animFrame + 1 : animFrame;
+						int currentAnimFrame = animFrame + 1;
 						var sprite = new SingleRowSprite (BaseFilename, currentAnimFrame, MaxAnimationFrame, Plist);
 						// Skew is a fraction of the sprite width, for example 0.2 of a 50 wide
 						// frame gives 10.

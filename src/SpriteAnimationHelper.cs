@@ -62,8 +62,7 @@ namespace Alien
             {
                 return "00" + frameNum;
             }
-            // The bound is < 999, so frame 999 falls through and returns null.
-            if (frameNum >= 100 && frameNum < 999)
+            if (frameNum >= 100 && frameNum <= 999)
             {
                 return "0" + frameNum;
             }

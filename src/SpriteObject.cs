@@ -561,6 +561,7 @@ namespace Alien
         {
             gamebody.StopAllMotion();
             StopAllActions();
+            UnscheduleAllSelectors();
             gamebody.MoveBackToStart();
         }
 

@@ -59,8 +59,8 @@ namespace Alien {
 			timeSubSeconds.DigitScale = 0.6f;
 			timeSubSeconds.CenterX = winCenterX + timeSubSeconds.Width / 2;
 			// The smaller sub-second digit is placed next to the seconds, with its vertical
-			// position derived from the seconds' half width and its own scaled height.
-			timeSubSeconds.CenterY = timeSeconds.CenterY - timeSecondsHalfWidth + timeSubSeconds.Height * timeSubSeconds.DigitScale / 2f;
+			// position derived from the seconds' half height and its own scaled height.
+			timeSubSeconds.CenterY = timeSeconds.CenterY - timeSeconds.Height / 2 + timeSubSeconds.Height * timeSubSeconds.DigitScale / 2f;
 			AddChild(timeSubSeconds, StatsOrderZ);
 		}
 		

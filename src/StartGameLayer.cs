@@ -113,6 +113,7 @@ namespace Alien
             spriteNames.Add(QualifyFilename(FilenameBackground));
             spriteNames.Add(QualifyFilename(FilenameButtonDefault));
             spriteNames.Add(QualifyFilename(FilenameButtonPressed));
+            spriteNames.Add(QualifyFilename(FilenameButtonGlowMain));
             spriteNames.Add(QualifyFilename(FilenameButtonGlowHeartbeat1));
             spriteNames.Add(QualifyFilename(FilenameButtonGlowHeartbeat2));
             spriteNames.Add(QualifyFilename(FilenameButtonGlowHeartbeat3));

@@ -66,9 +66,8 @@ namespace Alien
         public override void OnImpactStart(ContactListener listen, GameBody pObject, b2Fixture pFixtureExternal, b2Fixture pFixtureInteral)
         {
             pObject.LinearVelocity = new b2Vec2(pObject.LinearVelocity.x / PowerXDivNumber, pObject.LinearVelocity.y);
-            // Upward impulse from the twister body's PowerY, applied at world origin instead of
-            // the body's centre.
-            pObject.ApplyLinearImpulse(new b2Vec2(0, this.GetBody().PowerY), new b2Vec2(0, 0));
+            // Upward impulse from the twister body's PowerY, applied at the body's centre.
+            pObject.ApplyLinearImpulse(new b2Vec2(0, this.GetBody().PowerY), pObject.WorldCenter);
 
             if (CanPlayTwisterSound)
             {

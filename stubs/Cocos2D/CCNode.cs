@@ -246,6 +246,11 @@ namespace Cocos2D
             CCScheduler.Unschedule(this, selector);
         }
 
+        public void UnscheduleAllSelectors()
+        {
+            CCScheduler.UnscheduleAll(this);
+        }
+
         public CCAction RunAction(CCAction action)
         {
             CCScheduler.RunAction(this, action);

@@ -74,6 +74,10 @@ namespace Alien.Tests
 				List<string> shows = Shows(output);
 				Assert.Equal(Enumerable.Range(1, 7).Select(i => "IntroAni" + i), IntroScenes(shows));
 				AssertStageOneOne(output, shows.Last());
+				// A zooming scene moves toward its end scale of 1 and never past it.
+				var zooms = shows.Select(show => Regex.Match(show, @"^  (IntroAni\d) .* scale ([\d.]+)", RegexOptions.Multiline)).Where(m => m.Success);
+				foreach (var scales in zooms.GroupBy(m => m.Groups[1].Value, m => float.Parse(m.Groups[2].Value, System.Globalization.CultureInfo.InvariantCulture)))
+					Assert.True(scales.All(x => x <= 1) || scales.All(x => x >= 1), scales.Key + " zoomed past 1: " + string.Join(", ", scales));
 			}
 		}
 
@@ -173,6 +177,13 @@ namespace Alien.Tests
 			{
 				List<string> shows = Shows(device.Run(WatchingTheIntro("wait 7", Start, "wait 3.5", IntroButton)));
 				Assert.Equal(Enumerable.Range(1, 7).Select(i => "IntroAni" + i), IntroScenes(shows));
+				Assert.Contains("GameMenuSelectionLayer", shows.Last());
+				Assert.Contains(TitleMusic, shows.Last());
+			}
+			using (Device device = LaterRun())
+			{
+				// The intro chosen again as soon as the menu is back, before its music has switched.
+				List<string> shows = Shows(device.Run("wait 7", Start, "wait 3.5", IntroButton, "wait 41.5", IntroButton, "wait 45", "show"));
 				Assert.Contains("GameMenuSelectionLayer", shows.Last());
 				Assert.Contains(TitleMusic, shows.Last());
 			}

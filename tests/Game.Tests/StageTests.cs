@@ -140,10 +140,13 @@ namespace Alien.Tests
 		public void ASwipeLaunchesTheCharacterOnlyWhenItStandsAndATapFiresTheHitterItTouches()
 		{
 			Play(2, 1);
+			int landing = CCSimpleAudioEngine.SharedEngine.PlayedEffects.Count;
 			Swipe(true);
 			Assert.True(Alien.InitSpecialMove);
 			AndroidHost.Wait(0.6f);
 			Assert.True(Alien.GetBody().LinearVelocity.x > 3);
+			AndroidHost.Wait(2);
+			Assert.Contains(CCSimpleAudioEngine.SharedEngine.PlayedEffects.Skip(landing), e => e.Contains("alien_hit"));
 
 			Play(2, 1);
 			PutAlienAt(4, 8);

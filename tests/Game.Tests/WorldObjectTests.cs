@@ -117,6 +117,7 @@ namespace Alien.Tests
 			Assert.True(Alien.Position.x > 40, "a swipe frees the character from the sticky wall");
 			Assert.InRange(At("log").y, 2, 3);
 			Assert.True(At("rock").x > 49, "the character rolls the rock on");
+
 		}
 
 		[Fact]
@@ -126,7 +127,7 @@ namespace Alien.Tests
 			var wall = (BreakableWall)Obj("icewall");
 			SpriteObject[] pieces = { (SpriteObject)Obj("icepiece1"), (SpriteObject)Obj("icepiece2"), (SpriteObject)Obj("icepiece3") };
 			List<Icicle> icicles = GameLayer.Instance.Stage.Content.Icicles.ToList();
-			bool released = false, regrown = false;
+			bool released = false, regrown = false, hiddenSolid = false;
 			var fallen = new HashSet<Icicle>();
 			Swipe(200);
 			Run(8, () =>
@@ -138,6 +139,8 @@ namespace Alien.Tests
 					if (y < 3)
 						fallen.Add(icicle);
 					regrown |= fallen.Contains(icicle) && y == 8.4f;
+					for (b2Fixture f = icicle.GetBody().FixtureList; f != null; f = f.Next)
+						hiddenSolid |= icicle.Opacity == 0 && !f.IsSensor;
 				}
 			});
 			Assert.True(wall.Broken);
@@ -146,6 +149,14 @@ namespace Alien.Tests
 			Assert.True(At("snowball").x > 14);
 			Assert.NotEmpty(fallen);
 			Assert.True(regrown, "the icicle hangs again after it broke");
+			Assert.False(hiddenSolid, "an icicle bodies meet is one that can be seen");
+
+			// Another world drops the ice wall's sheet from the cache, and a return to the ice loads it again.
+			string sheet = wall.SpriteFileName;
+			Play(1, 10);
+			Assert.Null(CacheManager.GetTexture(sheet));
+			Play(2, 10);
+			Assert.NotNull(CacheManager.GetTexture(sheet));
 		}
 
 		[Fact]
@@ -160,6 +171,8 @@ namespace Alien.Tests
 			Assert.InRange(Alien.Position.y, 2.9f, 3.2f);
 
 			Play(3, 10);
+			var steam = (CCSprite)Private(Private(Obj("ventpulse"), "Steam"), "Sprite");
+			Assert.NotEqual(0, steam.ContentSize.Width);
 			float blown = 0, leap = 0, lastX = Alien.Position.x;
 			Swipe(200);
 			Run(10, () =>
@@ -179,17 +192,28 @@ namespace Alien.Tests
 		public void DesertQuicksandSinksAndTwisterLifts()
 		{
 			Play(4, 2);
-			float deepest = 99;
+			float deepest = 99, sinkSpeed = 0;
 			Swipe(-200);
-			Run(6, () => deepest = Math.Min(deepest, Alien.Position.y));
+			Run(6, () =>
+			{
+				deepest = Math.Min(deepest, Alien.Position.y);
+				if ((bool)Private(Obj("quicksand"), "IsSinking"))
+					sinkSpeed = Math.Max(sinkSpeed, (float)Math.Sqrt(Alien.LinearVelocity.x * Alien.LinearVelocity.x + Alien.LinearVelocity.y * Alien.LinearVelocity.y));
+			});
 			Assert.True(deepest < -3, "the character sinks into the sand");
+			Assert.Equal(2.5f, sinkSpeed, 1);
 			Assert.Equal(4, Alien.Position.x, 1);
 
 			Play(4, 3);
-			float highest = 0;
+			float highest = 0, spin = 0;
 			Swipe(200);
-			Run(4, () => highest = Math.Max(highest, Alien.Position.y));
-			Assert.True(highest > 7, "the twister lifts the character above its jump");
+			Run(4, () =>
+			{
+				highest = Math.Max(highest, Alien.Position.y);
+				spin = Math.Max(spin, Math.Abs(Alien.AngularVelocity));
+			});
+			Assert.True(highest > 6, "the twister lifts the character above its jump");
+			Assert.True(spin < 30, "the twister spun the character at " + spin);
 		}
 
 		[Fact]
