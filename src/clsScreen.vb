@@ -255,6 +255,8 @@ Public Class clsScreen
         Dim y As Integer = (Height - (sizeFuente * 2)) \ 2
         Dim x As Integer = (Width - (sizeFuente * msg.Length * 0.8)) \ 2
         grpScreen.DrawString(msg, fontGrande, brushRojo, x, y)
+        fontGrande.Dispose()
+        brushRojo.Dispose()
 
         ' Update shows the message at once and also handles pending window messages.
         Update()

@@ -250,9 +250,9 @@ Public Module mainAlien
 
     ''' <summary>
     ''' Returns the longest prefix of at most maxlen characters that ends before a space. Example:
-    ''' "abc def ghi" with maxlen 6 is cut to "abc de", the last space is at 3, so "abc" is
-    ''' returned. If there is no space in the first maxlen characters, the text is cut hard at
-    ''' maxlen.
+    ''' "abc def ghi" with maxlen 6: the last space at or before index 6 is at 3, so "abc" is
+    ''' returned; with maxlen 7 the space at 7 gives "abc def". If there is no such space, the
+    ''' text is cut hard at maxlen.
     ''' </summary>
     Private Function NextStringPart(ByVal m As String, ByVal maxlen As Integer) As String
         ' restituisce la più grande porzione di stringa della lunghezza specificata
@@ -262,8 +262,8 @@ Public Module mainAlien
         If m.Length <= maxlen Then
             Return m
         Else
+            sPos = m.LastIndexOf(" "c, maxlen)
             m = m.Substring(0, maxlen)
-            sPos = m.LastIndexOf(" "c)
             If sPos = -1 Then
                 Return m
             Else

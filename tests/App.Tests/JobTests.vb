@@ -150,7 +150,7 @@ Public Class JobTests
         Assert.True(Flag("Partita"))
         For Each c In {(3, 0, 2, 120, "Nonostante la tua strenua difesa, gli Alieni sono"),
                        (3, 0, 2, 0, "Atterrano gli Alieni e ti portano in trionfo,"),
-                       (10, 25, 2, 9000, "Sei un GRANDE! Anche gli Alieni riconoscono il"),
+                       (10, 25, 2, 9000, "Sei un GRANDE! Anche gli Alieni riconoscono il tuo"),
                        (10, 25, 0, 9000, "Sei stato un GRANDE! Anche gli Alieni hanno")}
             Aliens().Level = c.Item1
             Aliens().ShipDown = c.Item2
