@@ -32,7 +32,9 @@ namespace Alien.Tests
 				host.StandardInput.WriteLine("quit");
 				string output = host.StandardOutput.ReadToEnd();
 				Assert.True(host.WaitForExit(120000), "the host did not end");
-				Assert.True(host.ExitCode == 0, "the host failed: " + string.Join("\n", errors));
+				string errorText;
+				lock (errors) { errorText = string.Join("\n", errors); }
+				Assert.True(host.ExitCode == 0, "the host failed: " + errorText);
 				return output;
 			}
 		}
