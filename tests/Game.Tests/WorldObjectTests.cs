@@ -151,6 +151,17 @@ namespace Alien.Tests
 			Assert.True(regrown, "the icicle hangs again after it broke");
 			Assert.False(hiddenSolid, "an icicle bodies meet is one that can be seen");
 
+			// A regrown icicle touched while it shakes on the roof breaks only once it falls.
+			Icicle shaking = null;
+			for (int i = 0; i < 15 * 48 && shaking == null; i++)
+			{
+				AndroidHost.Frames(1);
+				shaking = icicles.FirstOrDefault(icicle => fallen.Contains(icicle) && icicle.Opacity == 255 && icicle.GetBody().Position.y == 8.4f);
+			}
+			Alien.SetTransform(shaking.GetBody().Position, 0);
+			AndroidHost.Frames(2);
+			Assert.False(shaking.Broken);
+
 			// Another world drops the ice wall's sheet from the cache, and a return to the ice loads it again.
 			string sheet = wall.SpriteFileName;
 			Play(1, 10);
