@@ -117,7 +117,6 @@ namespace Alien.Tests
 			Assert.True(Alien.Position.x > 40, "a swipe frees the character from the sticky wall");
 			Assert.InRange(At("log").y, 2, 3);
 			Assert.True(At("rock").x > 49, "the character rolls the rock on");
-
 		}
 
 		[Fact]
