@@ -111,13 +111,11 @@ Public Class clsScreen
     ''' <remarks></remarks>
     Public Sub Print(ByVal msg As String, Optional ByVal flagStayOnLine As Boolean = False)
         grpScreen.DrawString(msg, fntScreen, fntBrush, XCUR, YCUR)
-        ' The 8-pixel character step and the 20-pixel line step match WTXT and the row step in
-        ' Locate, so change them together.
         If flagStayOnLine Then
-            XCUR += 8 * msg.Length
+            XCUR += WTXT * msg.Length
         Else
             XCUR = 0
-            YCUR = YCUR + 20
+            YCUR = YCUR + 2 * HTXT
         End If
 
     End Sub
@@ -177,10 +175,10 @@ Public Class clsScreen
     ''' <param name="col">color de relleno</param>
     ''' <remarks></remarks>
     Public Sub BoxFilled(ByVal x1 As Integer, ByVal y1 As Integer, ByVal w As Integer, ByVal h As Integer, ByVal col As Integer)
-        Dim brGreen As New SolidBrush(GetDOSColor(col))
+        Dim brFill As New SolidBrush(GetDOSColor(col))
 
-        grpScreen.FillRectangle(brGreen, x1, y1, w, h)
-        brGreen.Dispose()
+        grpScreen.FillRectangle(brFill, x1, y1, w, h)
+        brFill.Dispose()
     End Sub
 
     ''' <summary>
