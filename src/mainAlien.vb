@@ -26,8 +26,7 @@ Public Module mainAlien
     '* this range will raise an error  */
     Public Const GROUNDHEIGHT As Integer = 28
     ''' <summary>
-    ''' Number of levels. The same constant also sizes the high-score table (slots 1 to 10) and sets
-    ''' the pause poll interval in milliseconds, so changing it changes all three.
+    ''' Number of levels.
     ''' </summary>
     Public Const LASTLEVEL As Integer = 10
 
@@ -440,7 +439,7 @@ Public Module mainAlien
         ' sincronizza con il temporizzatore. Move all sprites and then display to
         ' screen in new current positions. Generate all sounds and then
         ' do timer sync.
-        Dim Fuoco As enumSound
+        Dim Premio As enumSound
         ' Each sound variable starts as SNDNONE on every call and changes only when a call raises
         ' a sound.
         Dim Colpo As enumSound
@@ -466,14 +465,14 @@ Public Module mainAlien
             ComandoTerrestre.VisualizzaSprite(Colpo)
             ComandoAlieno.VisualizzaSprite(Bomba)
             ' visualizza numero di carri rimasti e aggiorna punteggio
-            VisualizzaPunteggio(ComandoTerrestre, ComandoAlieno, Fuoco)
+            VisualizzaPunteggio(ComandoTerrestre, ComandoAlieno, Premio)
             ' aggiorna schermo
             GameScreen.Update()
             ' suona gli effetti sonori
             PlaySound(Colpo)
             ' Sounds play after the screen update so they match the frame just shown.
             PlaySound(Bomba)
-            PlaySound(Fuoco)
+            PlaySound(Premio)
             ' sincronizza
             GameTimer.AwaitTick()
             ' check if game should end
@@ -486,7 +485,7 @@ Public Module mainAlien
             ' A level ends only when 25 ships are down, no cruiser or raider is left, and no alien
             ' bullet or bomb is still in flight. Until then the loop keeps running even with no
             ' ships on screen.
-            If ComandoAlieno.ShipDown = 25 Then
+            If ComandoAlieno.ShipDown = clsAlienCommand.SHIPPERLEVEL Then
                 If (ComandoAlieno.CruiserNum = 0) And IsNothing(ComandoAlieno.Raider) Then
                     FlagFineSchema = True
                     ' controlla se ci sono proiettili alieni in volo
@@ -611,7 +610,7 @@ Public Module mainAlien
         If Not FlagFineProgramma Then
             ' A win needs the last level with all 25 ships down, whether or not the player still
             ' has tanks.
-            If (ComandoAlieno.Level = LASTLEVEL) And (ComandoAlieno.ShipDown = 25) Then
+            If (ComandoAlieno.Level = LASTLEVEL) And (ComandoAlieno.ShipDown = clsAlienCommand.SHIPPERLEVEL) Then
                 If ComandoTerrestre.NumTanks > 0 Then
                     msg = "Sei un GRANDE! Anche gli Alieni riconoscono il tuo valore, " & _
                           "ed hanno deciso di stipulare la PACE PERPETUA con la " & _
@@ -709,8 +708,8 @@ Public Module mainAlien
         Dim Farg As Integer
 
         ' dimensiona le tabelle dei record
-        ReDim Topscore(LASTLEVEL)
-        ReDim Topname(LASTLEVEL)
+        ReDim Topscore(10)
+        ReDim Topname(10)
         ' primo record
         Farg = 1
         ' crea il file se non esiste
@@ -730,7 +729,7 @@ Public Module mainAlien
             Topname(Farg) = LineInput(1)
             ' Farg ends as the number of entries read plus one.
             Farg = Farg + 1
-            If Farg > LASTLEVEL Then Exit Do
+            If Farg > 10 Then Exit Do
         Loop
 
         ' chiude il file
@@ -756,7 +755,7 @@ Public Module mainAlien
         GameScreen.Print("Your score: " & CStr(ComandoTerrestre.Score))
 
         ' Controlla se il giocatore ha un nuovo record nella Top 10
-        For Farg = 1 To LASTLEVEL
+        For Farg = 1 To 10
 
             ' Strict greater-than: a score equal to an entry ranks below it, and a score of 0
             ' never enters. The first slot beaten becomes the new position.
@@ -778,7 +777,7 @@ Public Module mainAlien
                 ' Controlla se è stato inserito un nome
                 If Newname = "" Then Exit For
                 ' Inserisce il nuovo record al suo posto
-                For Counterslot = LASTLEVEL To Farg + 1 Step -1
+                For Counterslot = 10 To Farg + 1 Step -1
                     ' Shifting from the bottom up moves each entry down one slot; the old tenth
                     ' entry is dropped.
                     Topscore(Counterslot) = Topscore(Counterslot - 1)
@@ -796,7 +795,7 @@ Public Module mainAlien
                     ' empty slot.
                     PrintLine(1, Topscore(Counterslot), Topname(Counterslot))
                     Counterslot = Counterslot + 1
-                    If Counterslot > LASTLEVEL Then Exit Do
+                    If Counterslot > 10 Then Exit Do
                     If Topscore(Counterslot) = 0 Then Exit Do
                 Loop
                 FileClose(1)
@@ -808,7 +807,7 @@ Public Module mainAlien
                 GameScreen.Locate(4, 20)
                 GameScreen.Print("Everytime Top Best High Score Recordmen:")
 
-                For Counterslot = 1 To LASTLEVEL
+                For Counterslot = 1 To 10
                     If Topscore(Counterslot) = 0 Then Exit For
                     GameScreen.Locate(5 + Counterslot, 20)
                     GameScreen.Print( _
@@ -841,8 +840,7 @@ Public Module mainAlien
         Do
             ' attende il tasto
             System.Windows.Forms.Application.DoEvents()
-            ' Waits LASTLEVEL milliseconds (10) between polls.
-            System.Threading.Thread.Sleep(LASTLEVEL)
+            System.Threading.Thread.Sleep(10)
         Loop While Not GameKeyboard.IsPressed(Keys.Space)
 
         ' azzera il SPACE
