@@ -95,7 +95,7 @@ Public Class clsAlienCommand
         MaxBombGap = SHIPPERLEVEL
         ' Cruiser fire interval in frames: 20 up to level 3, 15 for levels 4 to 8, 10 for level 9,
         ' 5 from level 10.
-        MaxBulletGap = MAXBULLETNUM
+        MaxBulletGap = 20
         If Level > 3 Then MaxBulletGap = 15
         If Level > 8 Then MaxBulletGap = 10
         If Level > 9 Then MaxBulletGap = 5
@@ -113,7 +113,7 @@ Public Class clsAlienCommand
 
     Public Sub MuoviSprite()
         Dim f, b As clsSprite
-        Dim i, e, ir, j1, ic, id, ibomb, ibullet, i1, i2, i3, irait, ibar As Integer
+        Dim i, e, j1, ic, ibomb, i3, irait, ibar As Integer
 
         ' Funzione bombe
         For i = 0 To Bombs.Length - 1
@@ -432,7 +432,7 @@ Public Class clsAlienCommand
         Dim b As clsSprite
         Dim c As clsSprite
         Dim d As clsSprite
-        Dim e, i, j, x, y As Integer
+        Dim i, j, x, y As Integer
 
         ' Navi
         mySound = mainAlien.enumSound.SNDNONE

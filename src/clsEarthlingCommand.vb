@@ -45,8 +45,6 @@ Public Class clsEarthlingCommand
 
 
     Public Sub PrepareNewLevel()
-        Dim i As Integer
-
         ' All bullets are cleared. An existing tank keeps its position; only a missing one is
         ' placed, centred.
         ReDim Bullets(MAXBULLETNUM)
@@ -136,7 +134,6 @@ Public Class clsEarthlingCommand
 
     Public Sub ControllaCollisioni()
         Dim cb As clsSprite
-        Dim cs As clsSprite
 
         ' Controlla collisioni con il tank 
         If Not IsNothing(Tank) Then
