@@ -17,10 +17,10 @@ namespace Alien
         #region Fields 
 
         public float OffSetAngle;
-        private OnFadeInComplete af;
-        private OnFadeOutComplete ag;
+        private OnFadeInComplete fadeInComplete;
+        private OnFadeOutComplete fadeOutComplete;
         private GameBody gamebody;
-        private OnObjectStopMoving ah;
+        private OnObjectStopMoving objectStopMoving;
         public CCPoint OffSetLocation = new CCPoint(0, 0);
         protected string imagespritename = "";
         protected ImpactSound Sound;
@@ -44,12 +44,12 @@ namespace Alien
             add
             {
                 OnFadeInComplete o;
-                OnFadeInComplete x = af;
+                OnFadeInComplete x = fadeInComplete;
                 do
                 {
                     o = x;
                     OnFadeInComplete y = (OnFadeInComplete)Delegate.Combine(o, value);
-                    x = System.Threading.Interlocked.CompareExchange(ref af, y, o);
+                    x = System.Threading.Interlocked.CompareExchange(ref fadeInComplete, y, o);
                 }
                 while ((object)x != (object)o);
             }
@@ -57,14 +57,14 @@ namespace Alien
             {
                 OnFadeInComplete o;
 
-                OnFadeInComplete x = af;
+                OnFadeInComplete x = fadeInComplete;
 
 
                 do
                 {
                     o = x;
                     OnFadeInComplete y = (OnFadeInComplete)Delegate.Remove(o, value);
-                    x = System.Threading.Interlocked.CompareExchange(ref af, y, o);
+                    x = System.Threading.Interlocked.CompareExchange(ref fadeInComplete, y, o);
                 }
                 while ((object)x != (object)o);
             }
@@ -76,14 +76,14 @@ namespace Alien
             {
                 OnFadeOutComplete o;
 
-                OnFadeOutComplete x = ag;
+                OnFadeOutComplete x = fadeOutComplete;
 
 
                 do
                 {
                     o = x;
                     OnFadeOutComplete y = (OnFadeOutComplete)Delegate.Combine(o, value);
-                    x = System.Threading.Interlocked.CompareExchange(ref ag, y, o);
+                    x = System.Threading.Interlocked.CompareExchange(ref fadeOutComplete, y, o);
                 }
                 while ((object)x != (object)o);
             }
@@ -91,13 +91,13 @@ namespace Alien
             {
                 OnFadeOutComplete o;
 
-                OnFadeOutComplete x = ag;
+                OnFadeOutComplete x = fadeOutComplete;
 
                 do
                 {
                     o = x;
                     OnFadeOutComplete y = (OnFadeOutComplete)Delegate.Remove(o, value);
-                    x = System.Threading.Interlocked.CompareExchange(ref ag, y, o);
+                    x = System.Threading.Interlocked.CompareExchange(ref fadeOutComplete, y, o);
                 }
                 while ((object)x != (object)o);
             }
@@ -112,13 +112,13 @@ namespace Alien
             {
                 OnObjectStopMoving o;
 
-                OnObjectStopMoving x = ah;
+                OnObjectStopMoving x = objectStopMoving;
 
                 do
                 {
                     o = x;
                     OnObjectStopMoving y = (OnObjectStopMoving)Delegate.Combine(o, value);
-                    x = System.Threading.Interlocked.CompareExchange(ref ah, y, o);
+                    x = System.Threading.Interlocked.CompareExchange(ref objectStopMoving, y, o);
                 }
                 while ((object)x != (object)o);
             }
@@ -126,13 +126,13 @@ namespace Alien
             {
                 OnObjectStopMoving o;
 
-                OnObjectStopMoving x = ah;
+                OnObjectStopMoving x = objectStopMoving;
 
                 do
                 {
                     o = x;
                     OnObjectStopMoving y = (OnObjectStopMoving)Delegate.Remove(o, value);
-                    x = System.Threading.Interlocked.CompareExchange(ref ah, y, o);
+                    x = System.Threading.Interlocked.CompareExchange(ref objectStopMoving, y, o);
                 }
                 while ((object)x != (object)o);
             }
@@ -401,12 +401,12 @@ namespace Alien
         }
 
         /// <summary>
-        /// ah is not null-checked here; SetVelToZeroStopActivate only schedules this call when ah
-        /// is set.
+        /// objectStopMoving is not null-checked here; SetVelToZeroStopActivate only schedules this
+        /// call when objectStopMoving is set.
         /// </summary>
         protected void AfterMoveBackToStart(float delta)
         {
-            ah.Invoke();
+            objectStopMoving.Invoke();
         }
         public void StartMoving(float delta)
         {
@@ -487,7 +487,7 @@ namespace Alien
 
             MoveBackToStart(0);
 
-            if (ah != null)
+            if (objectStopMoving != null)
                 ScheduleOnce(AfterMoveBackToStart, .5f);
         }
 
@@ -649,7 +649,7 @@ namespace Alien
 
         public void FadeOut(float fadetime)
         {
-            FadeOut(fadetime, ag);
+            FadeOut(fadetime, fadeOutComplete);
         }
 
         /// <summary>
@@ -658,7 +658,7 @@ namespace Alien
         /// </summary>
         public void FadeOut(float fadetime, OnFadeOutComplete selector)
         {
-            ag = selector;
+            fadeOutComplete = selector;
             // SpriteContainer must be set, through AddSprite, before fading.
             SpriteContainer.FadeOut(fadetime);
 
@@ -668,13 +668,13 @@ namespace Alien
 
         public void RunAfterFadeOut(float delta)
         {
-            if (ag != null)
-                ag();
+            if (fadeOutComplete != null)
+                fadeOutComplete();
         }
 
         public void FadeIn(float fadetime)
         {
-            FadeIn(fadetime, af);
+            FadeIn(fadetime, fadeInComplete);
         }
 
         /// <summary>
@@ -682,7 +682,7 @@ namespace Alien
         /// </summary>
         public void FadeIn(float fadetime, OnFadeInComplete selector)
         {
-            af = selector;
+            fadeInComplete = selector;
             SpriteContainer.FadeIn(fadetime);
 
             // Run the FadeInComplete delegate after fadetime has passed.
@@ -690,8 +690,8 @@ namespace Alien
         }
         public void RunAfterFadeIn(float delta)
         {
-            if (af != null)
-                af();
+            if (fadeInComplete != null)
+                fadeInComplete();
         }
 
         public delegate void WhenNotMoving();
