@@ -43,30 +43,30 @@ namespace Alien
         {
             add
             {
-                OnFadeInComplete o;
-                OnFadeInComplete x = fadeInComplete;
+                OnFadeInComplete original;
+                OnFadeInComplete current = fadeInComplete;
                 do
                 {
-                    o = x;
-                    OnFadeInComplete y = (OnFadeInComplete)Delegate.Combine(o, value);
-                    x = System.Threading.Interlocked.CompareExchange(ref fadeInComplete, y, o);
+                    original = current;
+                    OnFadeInComplete modified = (OnFadeInComplete)Delegate.Combine(original, value);
+                    current = System.Threading.Interlocked.CompareExchange(ref fadeInComplete, modified, original);
                 }
-                while ((object)x != (object)o);
+                while ((object)current != (object)original);
             }
             remove
             {
-                OnFadeInComplete o;
+                OnFadeInComplete original;
 
-                OnFadeInComplete x = fadeInComplete;
+                OnFadeInComplete current = fadeInComplete;
 
 
                 do
                 {
-                    o = x;
-                    OnFadeInComplete y = (OnFadeInComplete)Delegate.Remove(o, value);
-                    x = System.Threading.Interlocked.CompareExchange(ref fadeInComplete, y, o);
+                    original = current;
+                    OnFadeInComplete modified = (OnFadeInComplete)Delegate.Remove(original, value);
+                    current = System.Threading.Interlocked.CompareExchange(ref fadeInComplete, modified, original);
                 }
-                while ((object)x != (object)o);
+                while ((object)current != (object)original);
             }
         }
 
@@ -74,32 +74,32 @@ namespace Alien
         {
             add
             {
-                OnFadeOutComplete o;
+                OnFadeOutComplete original;
 
-                OnFadeOutComplete x = fadeOutComplete;
+                OnFadeOutComplete current = fadeOutComplete;
 
 
                 do
                 {
-                    o = x;
-                    OnFadeOutComplete y = (OnFadeOutComplete)Delegate.Combine(o, value);
-                    x = System.Threading.Interlocked.CompareExchange(ref fadeOutComplete, y, o);
+                    original = current;
+                    OnFadeOutComplete modified = (OnFadeOutComplete)Delegate.Combine(original, value);
+                    current = System.Threading.Interlocked.CompareExchange(ref fadeOutComplete, modified, original);
                 }
-                while ((object)x != (object)o);
+                while ((object)current != (object)original);
             }
             remove
             {
-                OnFadeOutComplete o;
+                OnFadeOutComplete original;
 
-                OnFadeOutComplete x = fadeOutComplete;
+                OnFadeOutComplete current = fadeOutComplete;
 
                 do
                 {
-                    o = x;
-                    OnFadeOutComplete y = (OnFadeOutComplete)Delegate.Remove(o, value);
-                    x = System.Threading.Interlocked.CompareExchange(ref fadeOutComplete, y, o);
+                    original = current;
+                    OnFadeOutComplete modified = (OnFadeOutComplete)Delegate.Remove(original, value);
+                    current = System.Threading.Interlocked.CompareExchange(ref fadeOutComplete, modified, original);
                 }
-                while ((object)x != (object)o);
+                while ((object)current != (object)original);
             }
         }
         /// <summary>
@@ -110,31 +110,31 @@ namespace Alien
         {
             add
             {
-                OnObjectStopMoving o;
+                OnObjectStopMoving original;
 
-                OnObjectStopMoving x = objectStopMoving;
+                OnObjectStopMoving current = objectStopMoving;
 
                 do
                 {
-                    o = x;
-                    OnObjectStopMoving y = (OnObjectStopMoving)Delegate.Combine(o, value);
-                    x = System.Threading.Interlocked.CompareExchange(ref objectStopMoving, y, o);
+                    original = current;
+                    OnObjectStopMoving modified = (OnObjectStopMoving)Delegate.Combine(original, value);
+                    current = System.Threading.Interlocked.CompareExchange(ref objectStopMoving, modified, original);
                 }
-                while ((object)x != (object)o);
+                while ((object)current != (object)original);
             }
             remove
             {
-                OnObjectStopMoving o;
+                OnObjectStopMoving original;
 
-                OnObjectStopMoving x = objectStopMoving;
+                OnObjectStopMoving current = objectStopMoving;
 
                 do
                 {
-                    o = x;
-                    OnObjectStopMoving y = (OnObjectStopMoving)Delegate.Remove(o, value);
-                    x = System.Threading.Interlocked.CompareExchange(ref objectStopMoving, y, o);
+                    original = current;
+                    OnObjectStopMoving modified = (OnObjectStopMoving)Delegate.Remove(original, value);
+                    current = System.Threading.Interlocked.CompareExchange(ref objectStopMoving, modified, original);
                 }
-                while ((object)x != (object)o);
+                while ((object)current != (object)original);
             }
         }
         private WhenNotMoving WhenNotMovingAction { get; set; }
