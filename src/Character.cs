@@ -30,23 +30,23 @@ namespace Alien
 		private const int BurnedFlameOutMaxFrame = 2;
 
 		//frame intervals
-		private const float BecomeBallAnimationInterval = (float)1 / 20; //because length of animation is 1/3sec
-		private const float BecomeAlienAnimationInterval = (float)1 / 20; //because length of animation is 1/3sec
+		private const float BecomeBallAnimationInterval = 1f / 20; //because length of animation is 1/3sec
+		private const float BecomeAlienAnimationInterval = 1f / 20; //because length of animation is 1/3sec
 		/// <summary>
 		/// 9 frames at 1/15s is 0.6s.
 		/// </summary>
-		private const float FlyAnimationInterval = (float)1 / 15; //because length of animation is 0.6sec
+		private const float FlyAnimationInterval = 1f / 15; //because length of animation is 0.6sec
 		/// <summary>
 		/// 6 frames at 1/15s is 0.4s.
 		/// </summary>
-		private const float ImpactSideAnimationInterval = (float)1 / 15; //because length of animation is 0.4sec
-		private const float ImpactTopAnimationInterval = (float)1 / 15; //because length of animation is 0.4sec
+		private const float ImpactSideAnimationInterval = 1f / 15; //because length of animation is 0.4sec
+		private const float ImpactTopAnimationInterval = 1f / 15; //because length of animation is 0.4sec
 		/// <summary>
 		/// 4 frames at 1/16s is 0.25s.
 		/// </summary>
-		private const float BurnedAnimationInterval = (float)1 / 16; //length of animation is 1/4sec
-		private const float BurnedFlameInAnimationInterval = (float)1 / 16;
-		private const float BurnedFlameOutAnimationInterval = (float)1 / 16;
+		private const float BurnedAnimationInterval = 1f / 16; //length of animation is 1/4sec
+		private const float BurnedFlameInAnimationInterval = 1f / 16;
+		private const float BurnedFlameOutAnimationInterval = 1f / 16;
 
 		//suffixes appended to filenames
 		private const string DefaultSuffix = "_default";

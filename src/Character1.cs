@@ -25,7 +25,7 @@ namespace Alien
 
 
 		//frame intervals
-		private const float AbilityAnimationInterval = (float)1 / 15;
+		private const float AbilityAnimationInterval = 1f / 15;
 
 
 		/// <summary>
