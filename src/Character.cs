@@ -219,7 +219,7 @@ namespace Alien
 		{
 			return new b2Filter
 			{
-				categoryBits = 1,
+				categoryBits = GameBody.CollisionCategoryCharacter,
 				maskBits = 127
 			};
 		}
@@ -818,8 +818,8 @@ namespace Alien
 			// Sensors are category 1 and only detect category 8.
 			return new b2Filter
 			{
-				categoryBits = 1,
-				maskBits = 8
+				categoryBits = GameBody.CollisionCategoryCharacter,
+				maskBits = GameBody.CollisionCategoryGameObjects
 			};
 		}
 

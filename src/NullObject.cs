@@ -15,8 +15,8 @@ namespace Alien
 		/// </summary>
 		public override b2Filter GetFilter () {
 			return new b2Filter () {
-				categoryBits = 0x8000,
-				maskBits = 0x8000
+				categoryBits = GameBody.CollisionCategoryNullObject,
+				maskBits = GameBody.CollisionCategoryNullObject
 			};
 		}
 		/// <summary>
