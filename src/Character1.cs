@@ -187,7 +187,7 @@ namespace Alien
 			fixtureDef.Add(SetupCharacterBaseSensor());
 			SetBody(objectparams, fixtureDef, true);
 			// Sprite offsets are in physics units times 32 to get pixels.
-			AddSprite(AlienFileName, SpriteScale, 200, 1, new CCPoint(CharSpritePosX * 32, CharSpritePosY * 32), 0, false); 
+			AddSprite(AlienFileName, SpriteScale, 200, 1, new CCPoint(CharSpritePosX * Constants.PtmRatio, CharSpritePosY * Constants.PtmRatio), 0, false); 
 		}  
 
 		private b2FixtureDef SetupCharacterFixture()  
