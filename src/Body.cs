@@ -415,11 +415,11 @@ namespace Alien
         /// </summary>
         public b2Fixture GetSensorFixture()
         {
-            for (b2Fixture ce = Body.FixtureList; ce != null; ce = ce.Next)
+            for (b2Fixture fixture = Body.FixtureList; fixture != null; fixture = fixture.Next)
             {
-                if (ce.IsSensor)
+                if (fixture.IsSensor)
                 {
-                    return ce;
+                    return fixture;
                 }
             }
             return null;
@@ -588,7 +588,7 @@ namespace Alien
                 }
                 if (ChildGameBody != null)
                 {
-                    ChildGameBody.SetParentObject((IHasBody)childobject, this);
+                    ChildGameBody.SetParentObject(childobject, this);
                 }
             }
             return ChildGameBody;
