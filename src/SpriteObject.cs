@@ -410,7 +410,7 @@ namespace Alien
         }
         public void StartMoving(float delta)
         {
-            IsMoving = true; ;
+            IsMoving = true;
             MoveForward(0);
         }
 
