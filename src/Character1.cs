@@ -181,11 +181,11 @@ namespace Alien
 
 		public override void CreateCharacter(GameObjectParameters objectparams)  
 		{  
-			var fixtureDef = new List<b2FixtureDef> ();  
-			fixtureDef.Add (SetupCharacterFixture ());  
-			fixtureDef.Add (SetupCharacterSensorFixture ());   
-			fixtureDef.Add(SetupCharacterBaseSensor());
-			SetBody(objectparams, fixtureDef, true);
+			var fixtureDefs = new List<b2FixtureDef> ();  
+			fixtureDefs.Add (SetupCharacterFixture ());  
+			fixtureDefs.Add (SetupCharacterSensorFixture ());   
+			fixtureDefs.Add(SetupCharacterBaseSensor());
+			SetBody(objectparams, fixtureDefs, true);
 			// Sprite offsets are in physics units times 32 to get pixels.
 			AddSprite(AlienFileName, SpriteScale, 200, 1, new CCPoint(CharSpritePosX * Constants.PtmRatio, CharSpritePosY * Constants.PtmRatio), 0, false); 
 		}  
