@@ -26,7 +26,7 @@ namespace Alien
         }
 
         protected Breakable(BodyType bodyType, GameObjectParameters param, int breakableGroup, float AnimationInterval, int AnimationFrames)
-            : base(bodyType, param, "Ice", AnimationInterval, AnimationFrames, false)
+            : base(bodyType, param, AssetFolder.Ice, AnimationInterval, AnimationFrames, false)
         {
             this.BreakableGroup = breakableGroup;
         }

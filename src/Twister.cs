@@ -35,7 +35,7 @@ namespace Alien
 
     public class Twister : AnimatedSensorObject
     {
-        private const String Folder = "Desert";
+        private const String Folder = AssetFolder.Desert;
         private const Int32 MaxFrames = 4;
         private const Single AnimationInterval = .05f;//Seconds
         /// <summary>

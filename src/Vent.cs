@@ -17,7 +17,7 @@ namespace Alien
         /// The steam animation is frames 1 to 6 of "steam" from the Volcano folder, about 0.375
         /// seconds at 0.0625 seconds each.
         /// </summary>
-        private const String SteamFolder = "Volcano";
+        private const String SteamFolder = AssetFolder.Volcano;
         private const String SteamBaseName = "steam";
         private const Int32 SteamMaxFrame = 6;
         private const Single SteamAnimationInterval = 0.0625f;
