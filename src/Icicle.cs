@@ -43,7 +43,7 @@ namespace Alien
         {
             return new b2Filter()
             {
-                categoryBits = 32,
+                categoryBits = GameBody.CollisionCategoryIcicle,
                 maskBits = 9
             };
         }

@@ -13,8 +13,8 @@ namespace Alien
 			// Category bit 64, and collides only with category 1 bodies.
 			return new b2Filter () 
 			{ 
-				categoryBits = 64, 
-				maskBits = 1
+				categoryBits = GameBody.CollisionCategoryIcicleRoof, 
+				maskBits = GameBody.CollisionCategoryCharacter
 			};
 		}
 

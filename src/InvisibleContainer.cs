@@ -14,7 +14,7 @@ namespace Alien
 		{
 			b2Filter mListenerElementContainerFilter = new b2Filter();
 			// A body collides with this one only if both bodies' category and mask bits overlap.
-			mListenerElementContainerFilter.categoryBits = 256;
+			mListenerElementContainerFilter.categoryBits = GameBody.CollisionCategoryInvisibleContainer;
 			mListenerElementContainerFilter.maskBits = 136;
 			return mListenerElementContainerFilter;
 		}
