@@ -134,8 +134,8 @@ namespace Alien
                 b2PolygonShape shape = (b2PolygonShape)SensorFixture.Shape;
 
                 // Box2D units are scaled by 32 to pixels; a centroid x of 0.5 gives 16 pixels.
-                Single relativePosX = shape.Centroid.x * 32f;
-                Single relativePosY = shape.Centroid.y * 32f;
+                Single relativePosX = shape.Centroid.x * Constants.PtmRatio;
+                Single relativePosY = shape.Centroid.y * Constants.PtmRatio;
 
                 relativePosX += (OffsetPosition.X + SpriteContainer.SpriteContentSize.Width / 2);
                 relativePosY += (OffsetPosition.Y + SpriteContainer.SpriteContentSize.Height / 2);
