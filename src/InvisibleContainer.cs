@@ -12,11 +12,11 @@ namespace Alien
 	{
 		public override b2Filter GetFilter()
 		{
-			b2Filter mListenerElementContainerFilter = new b2Filter();
+			b2Filter filter = new b2Filter();
 			// A body collides with this one only if both bodies' category and mask bits overlap.
-			mListenerElementContainerFilter.categoryBits = GameBody.CollisionCategoryInvisibleContainer;
-			mListenerElementContainerFilter.maskBits = 136;
-			return mListenerElementContainerFilter;
+			filter.categoryBits = GameBody.CollisionCategoryInvisibleContainer;
+			filter.maskBits = 136;
+			return filter;
 		}
 
 		public InvisibleContainer (GameObjectParameters param) : base (BodyType.InvisibleContainer, param)

@@ -37,12 +37,12 @@ namespace Alien
 
         public override void OnImpactStart(ContactListener listen, GameBody pObject, b2Fixture pFixtureExternal, b2Fixture pFixtureInteral)
         {
-            var tempObj = GetBody().GetObjectChild() as IZoomTarget;
+            var zoomTarget = GetBody().GetObjectChild() as IZoomTarget;
             // Only children that implement IZoomTarget change the camera target. Others are
             // ignored.
-            if (tempObj != null)
+            if (zoomTarget != null)
             {
-                GameLayer.Instance.Stage.Content.ZoomFollow.SetNewTarget(tempObj);
+                GameLayer.Instance.Stage.Content.ZoomFollow.SetNewTarget(zoomTarget);
             }
         }
 
