@@ -20,7 +20,7 @@ namespace Alien
 
         public const float FadeInTime = 1.5f;
         public const int FramesNumber = 5;
-        public const float AnimInterval = 1f/48f;
+        public const float AnimInterval = Constants.GameAnimationInterval;
 
         private const int ShakePowerX = 5;
         private const float ShakeIntensity = 0.025f;
@@ -105,7 +105,7 @@ namespace Alien
             // Fixtures stop being sensors only after fade-in, so the icicle cannot collide while
             // invisible.
             GetBody().SetAllFixturesSensor(false);
-            ShakeObject(ShakePowerX, 00, ShakeIntensity,FallDelay, FadeInTime);
+            ShakeObject(ShakePowerX, 0, ShakeIntensity,FallDelay, FadeInTime);
         }
         public void OnShakeComplete()
         {
@@ -158,8 +158,7 @@ namespace Alien
             IceStage.ScheduleNextIcicle();
             ResetIcicle();
 
-            Action<float> delayedStartIce = (dt) => SetBackToActive(dt);
-            ScheduleOnce(delayedStartIce, RegenDelay);
+            ScheduleOnce((dt) => SetBackToActive(dt), RegenDelay);
         }
 
         public void ResetIcicle()
