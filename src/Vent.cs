@@ -104,9 +104,7 @@ namespace Alien
         #region Steam Animation
         private void InitSteamAnimation()
         {
-            CCPoint relPos = CCPoint.Zero;
-
-            Steam = new SpriteFrameRepeatAnimation(SteamBaseName, SteamFolder, SteamMaxFrame, SteamAnimationInterval, relPos, false /*loop*/, false /*smallstart*/);
+            Steam = new SpriteFrameRepeatAnimation(SteamBaseName, SteamFolder, SteamMaxFrame, SteamAnimationInterval, CCPoint.Zero, false /*loop*/, false /*smallstart*/);
 
             AddSteamAnimation();
         }
