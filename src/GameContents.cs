@@ -35,11 +35,11 @@ namespace Alien
 			{
 				int count = 0;
 
-				foreach (IGameObject gob in GameObjects) 
+				foreach (IGameObject obj in GameObjects) 
 				{
-					IHasBody gob2 = gob as IHasBody;
+					IHasBody bodyObject = obj as IHasBody;
 					
-					if (gob2 != null && gob2.GetBodyType() == BodyType.Crystal)
+					if (bodyObject != null && bodyObject.GetBodyType() == BodyType.Crystal)
 					{
 						count++;
 					}
@@ -66,7 +66,7 @@ namespace Alien
 				}
 
 				character = value;
-				AddChild(character, 200);
+				AddChild(character, Constants.DepthCharacter);
 			}
 		}
 
@@ -123,7 +123,7 @@ namespace Alien
 
 					// Z-order 200 is the character's layer; anything at or above it bypasses the
 					// batch so it can draw over the character.
-					if (gameOb.GetIsBatchItem() && cNode.ZOrder < 200) 
+					if (gameOb.GetIsBatchItem() && cNode.ZOrder < Constants.DepthCharacter) 
 					{
 						Logger.Print(GetType(), "Adding as batch node item: \"" + gameOb.GetName() + "\"");
 						BatchNodeLayer.AddNode (cNode, cNode.ZOrder);
