@@ -18,7 +18,7 @@ namespace Alien
         /// </summary>
         public static void AddNode(CCNode node, int depth)
         {
-            if (depth < 151)
+            if (depth < Constants.DepthBatchNodeFrameFront)
             {
                 // Both nodes only exist after a constructor ran for a level with a sprite sheet;
                 // before that, or after ClearCurrentTexture, they are null.
@@ -196,16 +196,16 @@ namespace Alien
             // The texture is registered with the cache before the batch nodes are built from it.
             if (BatchSpriteNames.Count > 0)
             {
-                string plistpath = SpriteAnimationHelper.GetTexturePath(SpriteSheet, SpriteSheet);
+                string texturePath = SpriteAnimationHelper.GetTexturePath(SpriteSheet, SpriteSheet);
                 CacheManager.AddPlistTexture(SpriteSheet, SpriteSheet, RAMPriority.High, true, BodyType.Wall);
 
                 // Both layers draw from the same texture, so back and front objects can each be
                 // batched.
-                BatchNodeBack = new CCSpriteBatchNode(plistpath);
-                BatchNodeFront = new CCSpriteBatchNode(plistpath);
+                BatchNodeBack = new CCSpriteBatchNode(texturePath);
+                BatchNodeFront = new CCSpriteBatchNode(texturePath);
 
-                contents.AddChild(BatchNodeBack, 0);
-                contents.AddChild(BatchNodeFront, 151);
+                contents.AddChild(BatchNodeBack, Constants.DepthBatchNodeFrameBack);
+                contents.AddChild(BatchNodeFront, Constants.DepthBatchNodeFrameFront);
             }
         }
 
