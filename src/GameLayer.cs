@@ -410,7 +410,7 @@ namespace Alien
 			{
 				if (b.UserData != null)
 				{
-					((IGameObject)b.UserData).SetPositionAndAngle(b.Position.x * 32f, b.Position.y * 32f, -1 * CCMacros.CCRadiansToDegrees(b.Angle));
+					((IGameObject)b.UserData).SetPositionAndAngle(b.Position.x * Constants.PtmRatio, b.Position.y * Constants.PtmRatio, -1 * CCMacros.CCRadiansToDegrees(b.Angle));
 				}
 			}
 

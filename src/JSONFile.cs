@@ -509,7 +509,7 @@ namespace Alien
         {
             // Scale is relative to 32 pixels per unit. Example: 64 gives 0.5, 16 gives 2. A value
             // of 0 gives infinity, because this is float division.
-            return 32f / GetImageCustomPropertyInt(index, "pixelsperunit", 32);
+            return Constants.PtmRatio / GetImageCustomPropertyInt(index, "pixelsperunit", 32);
         }
 
         /// <summary>

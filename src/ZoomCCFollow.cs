@@ -32,10 +32,10 @@ namespace Alien
         public static CCRect GetRectFromBorders(Border top, Border right, Border bottom, Border left)
         {
             // Border locations are scaled by 32 to form the rectangle.
-            float Left = left.Location.x * 32f;
-            float Bot = bottom.Location.y * 32f;
-            float Right = right.Location.x * 32f;
-            float Top = top.Location.y * 32f;
+            float Left = left.Location.x * Constants.PtmRatio;
+            float Bot = bottom.Location.y * Constants.PtmRatio;
+            float Right = right.Location.x * Constants.PtmRatio;
+            float Top = top.Location.y * Constants.PtmRatio;
             float Width = Right - Left;
             float Height = Top - Bot;
             return new CCRect(Left, Bot, Width, Height);
