@@ -77,11 +77,11 @@ namespace Alien
         /// </summary>
         private static readonly Dictionary<int, string> LevelAssetFolders = new Dictionary<int, string>
         {
-            {1, "Forest"},
-            {2, "Ice"},
-            {3, "Volcano"},
-            {4, "Desert"},
-            {5, "Machine"}
+            {1, AssetFolder.Forest},
+            {2, AssetFolder.Ice},
+            {3, AssetFolder.Volcano},
+            {4, AssetFolder.Desert},
+            {5, AssetFolder.Machine}
         };
 
         /// <summary>
