@@ -457,8 +457,7 @@ namespace Alien
                         gc.AddGameObject(new ZoomZone(param));
                         break;
                     case BodyType.BreakableIceWall:
-                        var wall = Rube.Ice.CreateWall(param, i, Json);
-                        gc.AddGameObject(wall);
+                        gc.AddGameObject(Rube.Ice.CreateWall(param, i, Json));
                         break;
                     case BodyType.BreakableWallPiece:
                         gc.AddGameObject(Rube.Ice.CreatePiece(param, i, Json));
@@ -537,9 +536,8 @@ namespace Alien
         private static BodyType NewBodyType(string typeStr)
         {
             BodyType type;
-            var f = BodyTypes.TryGetValue(typeStr, out type);
 
-            if (!f)
+            if (!BodyTypes.TryGetValue(typeStr, out type))
                 return BodyType.None;
 
             return type;
@@ -548,9 +546,8 @@ namespace Alien
         private static ImageType NewImageType(string typeStr)
         {
             ImageType type;
-            var f = ImageTypes.TryGetValue(typeStr, out type);
 
-            if (!f)
+            if (!ImageTypes.TryGetValue(typeStr, out type))
                 return ImageType.None;
 
             return type;
