@@ -247,7 +247,7 @@ namespace Alien {
 		}
 		
 		private void AddCrystalInScoreArea() {
-			scoreAreaCrystalSprite = GetSpriteFromImage(GetImagePath("stage_stat_crystal"));
+			scoreAreaCrystalSprite = GetSpriteFromImage(GetImagePath(StageStatsLayer.FilenameCrystal));
 			// With a 100-pixel crystal the offset is 100 * 0.6 / 1.5 = 40, measured from the
 			// centre of the score area.
 			var offsetX = scoreAreaCrystalSprite.ContentSize.Width * ScoreAreaElementScale / 1.5f;
@@ -345,7 +345,7 @@ namespace Alien {
 		}
 		
 		private void AddMedalWithAnimation(CCSprite medalSprite) {
-			AddChild(medalSprite, 0);
+			AddChild(medalSprite, MedalOrderZ);
 			
 			// The medal starts at 2.5 times its size and shrinks back to its original scale of 1
 			// while fading in from 0 to 255.
@@ -514,7 +514,7 @@ namespace Alien {
 		
 		private void TryUnlockLevels() {
 			// Level 1.
-			if (!Data.FirstLevelCleared && Data.PlayingLevel == 1 && Data.PlayingStageIsLast) {
+			if (!Data.FirstLevelCleared && Data.PlayingLevel == LevelCollection.Level1 && Data.PlayingStageIsLast) {
 				Data.OnFirstLevelCleared();
 			}
 		}
