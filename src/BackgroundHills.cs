@@ -24,9 +24,9 @@ namespace Alien
         {
             switch (GameData.SharedData.PlayingLevel)
             {
-                case 1: return 0;
-                case 2: return 0;
-                case 4: return -70;
+                case LevelCollection.Level1: return 0;
+                case LevelCollection.Level2: return 0;
+                case LevelCollection.Level4: return -70;
                 default: return 0;
             }
         }

@@ -25,16 +25,16 @@ namespace Alien
         {
             switch (GameData.SharedData.PlayingLevel)
             {
-                case 1: return 200;
-                case 2: return 200;
-                case 4: return 0;
+                case LevelCollection.Level1: return 200;
+                case LevelCollection.Level2: return 200;
+                case LevelCollection.Level4: return 0;
                 default: return 0;
             }
         }
 
         public override int GetZOrder()
         {
-            return 0;
+            return ZOrderSky;
         }
 
         public override SurfaceFormat GetSurfaceFormat()
