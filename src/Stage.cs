@@ -104,7 +104,7 @@ namespace Alien
         private void ActivateCharacterAbility()
         {
             // A swipe to the right maps to direction 1, and any other swipe to direction 0.
-            var direction = (SpecialMoveDirection) ((SwipeEndX > SwipeStartX) ? 1 : 0);
+            var direction = (SwipeEndX > SwipeStartX) ? SpecialMoveDirection.Right : SpecialMoveDirection.Left;
             Content.Character.ActivateSpecialMove(direction);
         }
     }
