@@ -24,7 +24,7 @@ namespace Alien
         /// A stage counts as cleared once the fragment is collected, whatever the crystal count or
         /// time left.
         /// </summary>
-        public bool Cleared { get { return FragmentCollected; ; } }
+        public bool Cleared { get { return FragmentCollected; } }
         
         public bool FragmentCollected { get; set; }
 
