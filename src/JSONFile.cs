@@ -348,9 +348,9 @@ namespace Alien
             return GetFixtureShapeVerticesX(index, fixtureIndex, shape).Count;
         }
 
-        public float GetFixtureShapeVerticeX(int index, int fixtureIndex, string shape, int index2)
+        public float GetFixtureShapeVerticeX(int index, int fixtureIndex, string shape, int vertexIndex)
         {
-            return (float)GetFixtureShapeVerticesX(index, fixtureIndex, shape)[index2];
+            return (float)GetFixtureShapeVerticesX(index, fixtureIndex, shape)[vertexIndex];
         }
         #endregion
 
@@ -359,9 +359,9 @@ namespace Alien
             return (float)worldFile["gravity"][value];
         }
 
-        public float GetFixtureShapeVerticeY(int index, int fixtureIndex, string shape, int index2)
+        public float GetFixtureShapeVerticeY(int index, int fixtureIndex, string shape, int vertexIndex)
         {
-            return (float)GetFixtureShapeVerticesY(index, fixtureIndex, shape)[index2];
+            return (float)GetFixtureShapeVerticesY(index, fixtureIndex, shape)[vertexIndex];
         }
 
         public JArray GetBodyFixture(int index)
