@@ -46,8 +46,7 @@ namespace Alien
 
         public static int FromEnum(this Level level)
         {
-            object value = Convert.ChangeType(level, level.GetTypeCode());
-            return (int)value;
+            return (int)Convert.ChangeType(level, level.GetTypeCode());
         }
     }
 }

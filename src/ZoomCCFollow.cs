@@ -227,9 +227,8 @@ namespace Alien
 		    }				
 			// Centres the followed node: half screen minus its position times scale, then clamped
 			// to the bounds.
-			CCPoint point = m_obHalfScreenSize;
             CCPoint resultant = m_pobFollowedNode.Position * m_pTarget.Scale;
-			CCPoint thepoint = point - resultant;
+			CCPoint thepoint = m_obHalfScreenSize - resultant;
             m_pTarget.Position = new CCPoint(MathHelper.Clamp(thepoint.X, m_fLeftBoundary, m_fRightBoundary), MathHelper.Clamp(thepoint.Y, m_fBottomBoundary, m_fTopBoundary));
 
             // The background layer follows the same scale and position as the main layer.
