@@ -264,7 +264,7 @@ namespace Alien
                 GameSounds.SharedGameSounds.PreloadUniversalSounds();
 
                 System.Threading.Thread thread = new System.Threading.Thread(
-                (System.Threading.ThreadStart)delegate(){
+                delegate(){
                     JSONFile json = new JSONFile();
                     json.ParseJSON("{}");//Parse into memory
                     PreloadCommonGraphics();
