@@ -178,14 +178,14 @@ namespace Alien
 			// Before the first level is cleared the menu always opens on the forest stages (level
 			// 1), ignoring showStages and levelSelected.
 			if(!GameData.SharedData.FirstLevelCleared)
-				ShowStages(1);
+				ShowStages(TagLevelForest);
 			else if(ShouldShowStages)
 				ShowStages(LevelSelected);
 		}
 
 		private void ShowForestLevelCompleted()
 		{
-			ShowStages (1);
+			ShowStages (TagLevelForest);
 			// One second later the layer zooms back out to the map, so the player sees the newly
 			// unlocked worlds.
 			LevelLayer.ScheduleOnce (dt => OnSelectionStagesNodePressed (), 1);
