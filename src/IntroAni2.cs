@@ -102,7 +102,7 @@ namespace Alien
             // A shake is used here instead of the zoom the other scenes use.
             PlayShakeAnimation(50.0f, 2.0f, 1.5f);
             Logger.Print(GetType(), "Transitioning to the next scene...");
-            ScheduleOnce(IntroManager.Instance.MakeTransition, 5.0f);
+            ScheduleOnce(IntroManager.Instance.MakeTransition, MediumDurationSeconds);
         }
     }
 

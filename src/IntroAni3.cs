@@ -122,7 +122,7 @@ namespace Alien
             // plays for about three seconds.
             ScheduleOnce(PlaySubsequentFire, 2.0f);
 
-            ScheduleOnce(IntroManager.Instance.MakeTransition, 5.0f);
+            ScheduleOnce(IntroManager.Instance.MakeTransition, MediumDurationSeconds);
         }
 
         /// <summary>

@@ -103,7 +103,7 @@ namespace Alien
             // instead of 0.9 as in the other scenes.
             PlayZoomAnimation(10.0f, 1.1f, 1.0f, this.AnchorPoint);
             Logger.Print(GetType(), "Transitioning to the next scene...");
-            ScheduleOnce(IntroManager.Instance.MakeTransition, 5.0f);
+            ScheduleOnce(IntroManager.Instance.MakeTransition, MediumDurationSeconds);
         }
     }
 }

@@ -78,7 +78,7 @@ namespace Alien
             // up, close to where the sweat sits.
             PlayZoomAnimation(10.0f, 0.9f, 1.0f, new CCPoint(0.5f, 0.75f));
 
-            ScheduleOnce(IntroManager.Instance.MakeTransition, 5.0f);
+            ScheduleOnce(IntroManager.Instance.MakeTransition, MediumDurationSeconds);
         }
     }
 }

@@ -99,7 +99,7 @@ namespace Alien
             AddChild(frameSpark);
 
             // The next scene starts after five seconds, whether or not the zoom has ended.
-            ScheduleOnce(IntroManager.Instance.MakeTransition, 5.0f);
+            ScheduleOnce(IntroManager.Instance.MakeTransition, MediumDurationSeconds);
         }
     }
 }

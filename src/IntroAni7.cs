@@ -91,7 +91,7 @@ namespace Alien
 			
 			// Fire switches at 2s; the scene moves on at 5s.
 			ScheduleOnce(PlaySubsequentFireFx, 2f);
-			ScheduleOnce(IntroManager.Instance.MakeTransition, 5f);
+			ScheduleOnce(IntroManager.Instance.MakeTransition, MediumDurationSeconds);
 		}
 
 		private void PlaySubsequentFireFx(float dt)
