@@ -40,7 +40,7 @@ namespace Alien
 			CacheManager.AddPlistTexture(BaseFilenameSubsequentFire, IntrosFolder, RAMPriority.High, false);
 
 			// Frames are cached through the plists above, so the dictionary is returned unchanged.
-			return spriteFrameNames;;
+			return spriteFrameNames;
 		}
 
 		public override void OnExit()
@@ -101,8 +101,7 @@ namespace Alien
 			
 			var winSize = CCDirector.SharedDirector.WinSize;
 			var fxPointX = winSize.Width * SubsequentFireFxWinPercentageX;
-			// Uses the start fire's Y share, which has the same value of 650/1000.
-			var fxPointY = winSize.Height * StartFireFxWinPercentageY;
+			var fxPointY = winSize.Height * SubsequentFireFxWinPercentageY;
 			var fxPoint = new CCPoint(fxPointX, fxPointY);
 			var subsequentFireFx = new SpriteFrameRepeatAnimation(BaseFilenameSubsequentFire, IntrosFolder, SubsequentFireMaxFrame, AnimationInterval, fxPoint, true, true);
 			AddChild(subsequentFireFx, -1);
