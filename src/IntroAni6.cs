@@ -58,13 +58,13 @@ namespace Alien
             float positionX = ccWinSize.Width / 2;
             float positionY = ccWinSize.Height / 2;
 
-            CCSprite scene = GetSpriteFromImage(GetImagePath(FilenameOutline));
-            scene.PositionX = positionX;
-            scene.PositionY = positionY;
+            CCSprite outline = GetSpriteFromImage(GetImagePath(FilenameOutline));
+            outline.PositionX = positionX;
+            outline.PositionY = positionY;
 
-            CCSprite ball = GetSpriteFromImage(GetImagePath(FilenameBody));
-            ball.PositionX = positionX;
-            ball.PositionY = positionY;
+            CCSprite body = GetSpriteFromImage(GetImagePath(FilenameBody));
+            body.PositionX = positionX;
+            body.PositionY = positionY;
 
             /* Alien */
             CCSprite spriteFrameAlien = CacheManager.GetSpriteFromPListFrame(SpriteAnimationHelper.GetFilename(BaseFilenameAlien, 1), SpriteAnimationHelper.GetPListPath(IntrosFolder, BaseFilenameAlien));
@@ -93,8 +93,8 @@ namespace Alien
             PlayZoomAnimation(10.0f, 0.9f, 1.0f, new CCPoint(0.6f, 0.6f));
             // The outline is drawn at the back, then the body; both animations use the default z
             // and so sit in front of them.
-            AddChild(scene, -2);
-            AddChild(ball, -1);
+            AddChild(outline, -2);
+            AddChild(body, -1);
             AddChild(frameAlien);
             AddChild(frameSpark);
 
