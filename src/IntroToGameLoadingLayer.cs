@@ -18,8 +18,7 @@ namespace Alien
 			// The pushed scene is popped straight back and wrapped in a resolution transition.
 			IntroManager intro = IntroManager.Instance;
 			intro.Push (IntroFactory.GetStartToGame ());
-			// Pop must return a CustomSceneLayer, or the cast throws.
-			ResolutionTransitionLayer transitionLayer = new ResolutionTransitionLayer (true, (CustomSceneLayer) intro.Pop());
+			ResolutionTransitionLayer transitionLayer = new ResolutionTransitionLayer (true, intro.Pop());
 			return transitionLayer.GetScene ();
 		}
 
