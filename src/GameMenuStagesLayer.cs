@@ -41,8 +41,7 @@ namespace Alien
 			{
 				for (int i = 0; i < StagesTotalNumber; i++) 
 				{
-					int n = i+1;
-					var stage = new ComplexMenuItem (Controller.LevelSelected, n, 
+					var stage = new ComplexMenuItem (Controller.LevelSelected, i + 1, 
 						sender => 
 						{
 							var item = sender as ComplexMenuItem;
