@@ -400,9 +400,9 @@ namespace Alien
         /// </summary>
         private void StartScaleAnimation(CCNode node, float scale, Action<CCNode> selector)
         {
-            var ScaleButtonUp = new CCScaleTo(DurationGlowEffect, scale);
+            var ScaleGlow = new CCScaleTo(DurationGlowEffect, scale);
             var SelectorCall = new CCCallFuncN(selector);
-            var Sequence = new CCSequence(ScaleButtonUp, SelectorCall);
+            var Sequence = new CCSequence(ScaleGlow, SelectorCall);
 
             node.RunAction(Sequence);
         }
