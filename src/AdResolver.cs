@@ -91,7 +91,7 @@ namespace Alien
             // The transition override must come right after Finish for Android to apply it to this
             // close.
             AndroidAdActivity.Activity.Finish ();
-            AndroidAdActivity.Activity.OverridePendingTransition (2130903056, 2130903057);
+            AndroidAdActivity.Activity.OverridePendingTransition (Resource.Layout.fadein, Resource.Layout.fadeout);
         }
 
         public void ShowAd(int level, int stage)

@@ -125,7 +125,7 @@ namespace Alien
             intent.SetFlags (ActivityFlags.ReorderToFront);
             Program.GameActivity.StartActivity (intent);
             // Must follow StartActivity so the transition applies to this launch.
-            Program.GameActivity.OverridePendingTransition (2130903058, 2130903058);
+            Program.GameActivity.OverridePendingTransition (Resource.Layout.hold, Resource.Layout.hold);
         }
 
         public void Proceed()
