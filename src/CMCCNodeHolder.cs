@@ -161,8 +161,8 @@ namespace Alien
 
 				public void FadeIn (float fadetime)
 				{
-						CCFadeTo fadeOut = new CCFadeTo (fadetime, 255);
-						BaseNode.RunAction (fadeOut);
+						CCFadeTo fadeIn = new CCFadeTo (fadetime, 255);
+						BaseNode.RunAction (fadeIn);
 				}
 
 				/// <summary>
