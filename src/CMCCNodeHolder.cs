@@ -229,7 +229,7 @@ namespace Alien
 						SetInititalBaseSprite ();
 				}
 
-				public SpriteHolder (CCSprite sprite, string spritefilename, CCPoint pos, float scale, float opacity, bool flipX, float angle) : base((CCNode)sprite, pos, scale, opacity, flipX, angle)
+				public SpriteHolder (CCSprite sprite, string spritefilename, CCPoint pos, float scale, float opacity, bool flipX, float angle) : base(sprite, pos, scale, opacity, flipX, angle)
 				{
 						SpriteFileName = spritefilename;
 						if (Sprite != null) {
