@@ -317,8 +317,7 @@ namespace Alien
         /// </summary>
         private string GetLoadSoundFilePath(string fileWithExtension)
         {
-            string returnValue = Path.Combine(SoundsFolder, fileWithExtension);
-            return returnValue;
+            return Path.Combine(SoundsFolder, fileWithExtension);
         }
 
         public void PlayCrystalCollection()
