@@ -137,9 +137,7 @@ namespace Alien
                 NetworkInfo info = manager.ActiveNetworkInfo;
 
                 // With no active network Android returns null, which counts as offline here.
-                var hasConnection = info != null && info.IsAvailable;
-
-                return hasConnection;
+                return info != null && info.IsAvailable;
             }
         }
     }
