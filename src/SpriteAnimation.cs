@@ -255,7 +255,6 @@ namespace Alien
 	
 		private void InitSprite ()
 		{
-				string spriteFilename = SpriteAnimationHelper.GetFilename (BaseFilename, CurrentFrame);
 				Sprite = new CCSprite ();
 				UpdateFrame ();
 				this.AddChild (Sprite);
