@@ -22,11 +22,11 @@ namespace Alien
     public class Program : Microsoft.Xna.Framework.AndroidGameActivity
     {
         /// <summary>
-        /// These converter instances are created but never read in the shown code.
+        /// These converter instances are created but never read.
         /// </summary>
-        private CCRectConverter Temp1 = new CCRectConverter();
-        private CCPointConverter Temp2 = new CCPointConverter();
-        private CCSizeConverter Temp3 = new CCSizeConverter();
+        private CCRectConverter RectConverter = new CCRectConverter();
+        private CCPointConverter PointConverter = new CCPointConverter();
+        private CCSizeConverter SizeConverter = new CCSizeConverter();
 
         public static Program GameActivity;
         public static bool IsLowRamDevice;
