@@ -283,9 +283,9 @@ namespace Alien
         /// Only world 1 has its effects unloaded; other numbers skip straight to resetting the
         /// effect volume.
         /// </summary>
-        public void UnloadSounds(int Stage)
+        public void UnloadSounds(int level)
         {
-            switch(Stage)
+            switch(level)
             {
                 case 1:
                     UnloadSounds(ForestSounds); break;
