@@ -7,7 +7,7 @@ using Xunit;
 
 namespace Alien.Tests
 {
-	/// <summary>Issue 5's intro, menu, options and kept-settings jobs from the start command, then the rules they rest on.</summary>
+	/// <summary>The intro, menu, options and kept-settings jobs from the start command, then the rules they rest on.</summary>
 	public class MenuTests
 	{
 		// Screen points of the buttons, from the positions that `show` gives in design points.

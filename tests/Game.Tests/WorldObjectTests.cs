@@ -1,4 +1,4 @@
-// Job 9: each world's objects do their part in a shipped stage, loaded in-process through the game's own
+// Each world's objects do their part in a shipped stage, loaded in-process through the game's own
 // loading path and played with the host's frames and touches; then the contact filters and the level
 // properties that the objects rest on.
 using System;
