@@ -66,7 +66,7 @@ namespace Alien.Tests
 			Alien.GetBody().SetTransform(new Box2D.Common.b2Vec2(x, y), 0);
 		}
 
-		static float FragmentX { get { return ((IHasBody)Content.GetGameObjectByName("fragment")).GetBody().Position.x; } }
+		static float FragmentX { get { return Content.GetGameObjectByName("fragment").GetBody().Position.x; } }
 
 		static void Clear()
 		{
