@@ -10,7 +10,7 @@ namespace Alien
     public abstract class BackGroundLayer : CCNode
     {
         public const int ZOrderHills = 50;
-        public const int ZOrderSky = 00;
+        public const int ZOrderSky = 0;
 
         #region Properties
         public BackGroundsCollection BGSprites { get; private set; }
